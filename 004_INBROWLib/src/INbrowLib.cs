@@ -54,6 +54,8 @@ public sealed class _DINbrowEvents_SinkHelper : _DINbrowEvents
         [DispId(-552)]
         [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.InternalCall)]
         public virtual extern void AboutBox();
+
+        public virtual extern event _DINbrowEvents_SelectionChangedEventHandler SelectionChanged;
     }
     [TypeLibType(TypeLibTypeFlags.FDispatchable | TypeLibTypeFlags.FHidden)]
     [InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]

@@ -308,7 +308,7 @@ public static unsafe int ntxCreateRtProcess(int hLoc, string strName,
 	sbyte* _Psz1 = GetUnmanagedString( strName );
 	sbyte* _Psz2 = GetUnmanagedString( strArgs );
 	hProc = Module.ntxCreateRtProcess(hLoc, _Psz1, _Psz2,
-		0,	(uint)flags); 
+		null,	(uint)flags); 
 	FreeUnmanagedString( _Psz1 );
 	FreeUnmanagedString( _Psz2 );
 	if (-1 == hProc) throw new INtimeException(Module.ntxGetLastRtError());
@@ -521,7 +521,7 @@ public static unsafe void ntxReadRtBytes(int hSrc,   int pSrc,
 
 
 	byte* _Pb = GetBytes( len );
-	short status = Module.ntxCopyRtData(hSrc, (uint)pSrc, NTX_LOCAL,_Pb, (uint)len);
+	short status = Module.ntxCopyRtData(hSrc, (void*)(uint)pSrc, NTX_LOCAL,_Pb, (uint)len);
 	try{
 		if (status != E_OK)
 			throw new INtimeException (status);
@@ -759,7 +759,7 @@ public static unsafe void ntxWriteRtBytes(byte[] pSrc, int hDst,  int pDst, int 
 		_Pb[i] = pSrc[i];
 
 	short status = Module.ntxCopyRtData(NTX_LOCAL,  _Pb, hDst, 
-				  (uint)pDst, (uint)len);
+				  (void*)(uint)pDst, (uint)len);
 
 	FreeBytes( (byte*)_Pb );
 	if (status != E_OK)		

@@ -201,7 +201,7 @@ internal class Module
 	[DllImport("ntxdot.dll", CallingConvention = CallingConvention.Cdecl, CharSet = CharSet.None, EntryPoint = "ntxCopyRtData", ExactSpelling = false, PreserveSig = true, SetLastError = false)]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
 	[SuppressUnmanagedCodeSecurity]
-	public static extern short ntxCopyRtData(int p0, uint p1, int p2, uint p3, uint p4);
+	public unsafe static extern short ntxCopyRtData(int p0, void* p1, int p2, void* p3, uint p4);
 
 	/// <summary>
 	/// The uint argument is the capacity of the destination buffer, and the ushort result is a
@@ -229,7 +229,7 @@ internal class Module
 	[DllImport("ntxdot.dll", CallingConvention = CallingConvention.Cdecl, CharSet = CharSet.None, EntryPoint = "ntxReleaseRtBuffer", ExactSpelling = false, PreserveSig = true, SetLastError = false)]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
 	[SuppressUnmanagedCodeSecurity]
-	public unsafe static extern short ntxReleaseRtBuffer(int p0, byte* p1);
+	public unsafe static extern short ntxReleaseRtBuffer(int p0, void* p1);
 
 	/// <summary>
 	/// The returned byte pointer refers to memory owned by the native side rather than the managed
