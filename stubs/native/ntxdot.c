@@ -723,6 +723,7 @@ short ntxRegisterSponsor(const char *name)
 {
     pthread_mutex_lock(&lock);
     short status = add_name(&sponsors, name);
+    pthread_cond_broadcast(&changed);
     pthread_mutex_unlock(&lock);
     return status;
 }
