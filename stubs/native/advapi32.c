@@ -5,6 +5,7 @@
 #include <ctype.h>
 #include <dirent.h>
 #include <limits.h>
+#include <poll.h>
 #include <pthread.h>
 #include <stdint.h>
 #include <stdio.h>
@@ -102,12 +103,18 @@ static void watch_tree(int fd, const char *path, int subtree)
 
 struct notify { int fd; intptr_t event; };
 
+/* Waits for a change, then for the changes to settle (a key's folder comes before its values), and
+ * signals the event. */
 static void *notify_thread(void *arg)
 {
     struct notify *n = arg;
     char buffer[4096];
-    if (read(n->fd, buffer, sizeof buffer) > 0)
+    struct pollfd more = { n->fd, POLLIN, 0 };
+    if (read(n->fd, buffer, sizeof buffer) > 0) {
+        while (poll(&more, 1, 200) > 0 && read(n->fd, buffer, sizeof buffer) > 0)
+            ;
         SetEvent(n->event);
+    }
     close(n->fd);
     free(n);
     return NULL;
