@@ -23,12 +23,12 @@ Public Class ToIntp
         If extdeps Is Nothing Then
             extdeps = ""
         End If
-        ' InStr is 1-based but the String indexer is 0-based, so extdeps(i + 5) reads the second
-        ' character after the matched "ecpp7". The search runs on the lowercased copy, but the
-        ' original string is indexed.
+        ' InStr is 1-based but the String indexer is 0-based, so extdeps(i + 4) reads the
+        ' character right after the matched "ecpp7". The search runs on the lowercased copy, but
+        ' the original string is indexed.
         i = InStr(extdeps.ToLower, "ecpp7")
         If i > 0 Then
-            If UCase(extdeps(i + 5)) = "E" Then
+            If UCase(extdeps(i + 4)) = "E" Then
                 compiler.ExceptionHandling = cppExceptionHandling.cppExceptionHandlingYes
             End If
         Else
@@ -36,7 +36,7 @@ Public Class ToIntp
             ' "ecpp7" into "ecpp77".
             i = InStr(extdeps.ToLower, "ecpp")
             If i > 0 Then
-                If UCase(extdeps(i + 4)) = "E" Then
+                If UCase(extdeps(i + 3)) = "E" Then
                     compiler.ExceptionHandling = cppExceptionHandling.cppExceptionHandlingYes
                 End If
                 ' Left keeps the text before the match and Mid resumes right after the 4
@@ -79,13 +79,13 @@ Public Class ToIntp
         End If
         i = InStr(extdeps.ToLower, "ecpp7")
         If i > 0 Then
-            If UCase(extdeps(i + 5)) = "E" Then
+            If UCase(extdeps(i + 4)) = "E" Then
                 compiler.ExceptionHandling = cppExceptionHandling.cppExceptionHandlingYes
             End If
         Else
             i = InStr(extdeps.ToLower, "ecpp")
             If i > 0 Then
-                If UCase(extdeps(i + 4)) = "E" Then
+                If UCase(extdeps(i + 3)) = "E" Then
                     compiler.ExceptionHandling = cppExceptionHandling.cppExceptionHandlingYes
                 End If
                 extdeps = Left(extdeps, i - 1) & "ecpp7" & Mid(extdeps, i + 4)

@@ -1,3 +1,5 @@
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' A solution in a folder of its own with old-style projects, and the stand-in host run on it.
 ''' </summary>
