@@ -4,6 +4,8 @@
 // methods that are called), loads an add-in from its .AddIn file and runs its command, or runs a
 // macro. Text written to an output pane or the command window goes to standard output.
 //
+// Leaving it closes the solution, saving what changed.
+//
 //   VsHost.exe SOLUTION.sln [--select NAME,...] [--command-window]
 //              (--addin FILE.AddIn --command PROGID.NAME | --macro ASSEMBLY.dll SUB)
 using System;
@@ -132,6 +134,7 @@ namespace VsHost
 
         public readonly _DTE DTE;
         private string m_solution = "";
+        private bool m_solutionChanged;
         private List<Entry> m_projects = new List<Entry>(), m_opened = new List<Entry>();
         private string[] m_header = new string[0], m_footer = new string[0];
         private readonly List<string> m_selected = new List<string>();
@@ -271,11 +274,13 @@ namespace VsHost
                 case "get_Projects":
                     return Collection.Make<Projects>(() => m_projects.Select(p => p.Project).ToList(), o => ((Project)o).Name);
                 case "Remove":
+                    m_solutionChanged = true;
                     m_projects.RemoveAll(p => p.Project == args[0]);
                     return null;
                 case "AddFromFile":
                     string path = Path.GetFullPath((string)args[0]);
                     string relative = MakeRelative(path);
+                    m_solutionChanged = true;
                     Match guid = Regex.Match(File.ReadAllText(path), "\\{[0-9A-Fa-f-]{36}\\}");
                     return Add(VcProjectType, Path.GetFileNameWithoutExtension(path), relative,
                         guid.Success ? guid.Value : "{" + System.Guid.NewGuid().ToString().ToUpper() + "}").Project;
@@ -293,6 +298,9 @@ namespace VsHost
         {
             foreach (Entry e in m_opened.Where(p => p.Changed))
                 e.Document.Save(FullPath(e));
+            if (!m_solutionChanged)
+                return;
+            m_solutionChanged = false;
             List<string> lines = new List<string>(m_header);
             foreach (Entry e in m_projects)
             {
@@ -485,6 +493,8 @@ namespace VsHost
                         default: throw new ArgumentException("Unknown option " + args[i]);
                     }
                 }
+                if (host.m_solution != "")
+                    host.ExecuteCommand("File.CloseSolution", "");
                 return 0;
             }
             catch (Exception e)
