@@ -26,11 +26,7 @@ Partial Friend Class ClientDlg
     Public Overrides Function CheckParams() As Boolean
         CheckParams = False
         With m_si
-            .prio = CheckPrio(IDC_PRIO)
-            If .prio = -1 Then Exit Function
-            .stacksize = CheckPrio(IDC_STACKSIZE)
-            If .stacksize = -1 Then Exit Function
-            .stacksize *= 1024
+            If Not CheckThread(IDC_PRIO, IDC_STACKSIZE) Then Exit Function
             If String.Compare(IDC_TIMEOUT.Text.Trim(), "INFINITE", True) = 0 Then
                 .timeout = "INFINITE"
             Else
@@ -44,12 +40,8 @@ Partial Friend Class ClientDlg
     End Function
 
     Public Overrides Sub AddSources()
-        AddThreadLines("DECLARE_CLIENT", TextCreate())
+        AddThreadLines("DECLARE_CLIENT", CreateLine())
         WriteThreadSources("CIClientThread", "Execute(void)")
-    End Sub
-
-    Public Overrides Sub EditSources()
-        ReplaceMain(m_si.name, TextCreate())
     End Sub
 
     Public Overrides Sub Remove(ByRef parent As MenuDlg, ByRef si As STEPINFO)
@@ -59,9 +51,9 @@ Partial Friend Class ClientDlg
     ''' <summary>
     ''' Example: "  CREATE_CLIENT(Client1, INFINITE, 160, 4096)": name, timeout, priority and stack size.
     ''' </summary>
-    Private Function TextCreate() As String
+    Protected Overrides Function CreateLine() As String
         With m_si
-            TextCreate = "  CREATE_CLIENT(" + .name + ", " + .timeout + ", " + .prio.ToString + ", " + .stacksize.ToString + ")"
+            CreateLine = "  CREATE_CLIENT(" + .name + ", " + .timeout + ", " + .prio.ToString + ", " + .stacksize.ToString + ")"
         End With
     End Function
 

@@ -27,8 +27,31 @@ Public Class Dlg
     Public Overridable Sub AddSources()
     End Sub
 
+    ''' <summary>
+    ''' Rewrites the element's create line, the one line that its editable values change.
+    ''' </summary>
     Public Overridable Sub EditSources()
+        ReplaceMain(m_si.name, CreateLine())
     End Sub
+
+    ''' <summary>
+    ''' The element's line in its kind's create section.
+    ''' </summary>
+    Protected Overridable Function CreateLine() As String
+        CreateLine = ""
+    End Function
+
+    ''' <summary>
+    ''' Reads a thread's priority and its stack size in kilobytes into m_si; False when one is bad.
+    ''' </summary>
+    Protected Function CheckThread(ByVal prio As TextBox, ByVal stacksize As TextBox) As Boolean
+        m_si.prio = CheckPrio(prio)
+        If m_si.prio = -1 Then Return False
+        m_si.stacksize = CheckPrio(stacksize)
+        If m_si.stacksize = -1 Then Return False
+        m_si.stacksize *= 1024
+        Return True
+    End Function
 
     Public Overridable Function CheckParams() As Boolean
         CheckParams = True

@@ -31,11 +31,7 @@ Partial Friend Class IntDlg
         CheckParams = False
         Dim message As String = "Please enter a decimal or hexadecimal value" + Environment.NewLine + "between {0} and {1}."
         With m_si
-            .prio = CheckPrio(IDC_PRIO)
-            If .prio = -1 Then Exit Function
-            .stacksize = CheckPrio(IDC_STACKSIZE)
-            If .stacksize = -1 Then Exit Function
-            .stacksize *= 1024
+            If Not CheckThread(IDC_PRIO, IDC_STACKSIZE) Then Exit Function
             .irq = CheckNum(IDC_IRQ, String.Format(message, 0, 255), 0, 255)
             If .irq = -1 Then Exit Function
             .maxint = CheckNum(IDC_MAXINT, String.Format(message, 1, 255), 1, 255)
@@ -50,12 +46,8 @@ Partial Friend Class IntDlg
     End Function
 
     Public Overrides Sub AddSources()
-        AddThreadLines("DECLARE_INT", TextCreate())
+        AddThreadLines("DECLARE_INT", CreateLine())
         WriteThreadSources("CIInterruptThread", "OnInterrupt(void)")
-    End Sub
-
-    Public Overrides Sub EditSources()
-        ReplaceMain(m_si.name, TextCreate())
     End Sub
 
     Public Overrides Sub Remove(ByRef parent As MenuDlg, ByRef si As STEPINFO)
@@ -66,9 +58,9 @@ Partial Friend Class IntDlg
     ''' Example: "  CREATE_INT(Interrupt1, 5, 1, 0, 0, 130, 4096)": name, level, queued interrupts,
     ''' vendor and device IDs, priority and stack size.
     ''' </summary>
-    Private Function TextCreate() As String
+    Protected Overrides Function CreateLine() As String
         With m_si
-            TextCreate = "  CREATE_INT(" + .name + ", " + .irq.ToString + ", " + .maxint.ToString + ", " + .ven + ", " + .dev + _
+            CreateLine = "  CREATE_INT(" + .name + ", " + .irq.ToString + ", " + .maxint.ToString + ", " + .ven + ", " + .dev + _
                 ", " + .prio.ToString + ", " + .stacksize.ToString + ")"
         End With
     End Function

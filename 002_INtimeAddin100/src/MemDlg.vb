@@ -32,11 +32,7 @@ Partial Friend Class MemDlg
     Public Overrides Sub AddSources()
         InsertInHeader("externs", "extern CISharedMemory" + vbTab + m_si.name + ";")
         InsertInMain("globals", "CISharedMemory" + vbTab + m_si.name + ";")
-        InsertInMain("create", TextCreate())
-    End Sub
-
-    Public Overrides Sub EditSources()
-        ReplaceMain(m_si.name, TextCreate())
+        InsertInMain("create", CreateLine())
     End Sub
 
     Public Overrides Sub Remove(ByRef parent As MenuDlg, ByRef si As STEPINFO)
@@ -48,8 +44,8 @@ Partial Friend Class MemDlg
     ''' <summary>
     ''' Example: "  CREATE_MEM(Memory1, 4096)": name and size in bytes.
     ''' </summary>
-    Private Function TextCreate() As String
-        TextCreate = "  CREATE_MEM(" + m_si.name + ", " + m_si.size.ToString + ")"
+    Protected Overrides Function CreateLine() As String
+        CreateLine = "  CREATE_MEM(" + m_si.name + ", " + m_si.size.ToString + ")"
     End Function
 
     Private Sub Dlg_Help(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles IDC_MYHELP.Click

@@ -23,11 +23,7 @@ Partial Friend Class PollDlg
     Public Overrides Function CheckParams() As Boolean
         CheckParams = False
         With m_si
-            .prio = CheckPrio(IDC_PRIO)
-            If .prio = -1 Then Exit Function
-            .stacksize = CheckPrio(IDC_STACKSIZE)
-            If .stacksize = -1 Then Exit Function
-            .stacksize *= 1024
+            If Not CheckThread(IDC_PRIO, IDC_STACKSIZE) Then Exit Function
             .period = CheckNum(IDC_PERIOD, "Please enter a decimal or hexadecimal value" + Environment.NewLine + "between 1 and 65535.", 1, 65535)
             If .period = -1 Then Exit Function
             .name = IDC_NAME.Text
@@ -36,12 +32,8 @@ Partial Friend Class PollDlg
     End Function
 
     Public Overrides Sub AddSources()
-        AddThreadLines("DECLARE_POLL", TextCreate())
+        AddThreadLines("DECLARE_POLL", CreateLine())
         WriteThreadSources("CIPollThread", "OnPoll(void)")
-    End Sub
-
-    Public Overrides Sub EditSources()
-        ReplaceMain(m_si.name, TextCreate())
     End Sub
 
     Public Overrides Sub Remove(ByRef parent As MenuDlg, ByRef si As STEPINFO)
@@ -51,9 +43,9 @@ Partial Friend Class PollDlg
     ''' <summary>
     ''' Example: "  CREATE_POLL(Poll1, 100, 160, 4096)": name, period, priority and stack size.
     ''' </summary>
-    Private Function TextCreate() As String
+    Protected Overrides Function CreateLine() As String
         With m_si
-            TextCreate = "  CREATE_POLL(" + .name + ", " + .period.ToString + ", " + .prio.ToString + ", " + .stacksize.ToString + ")"
+            CreateLine = "  CREATE_POLL(" + .name + ", " + .period.ToString + ", " + .prio.ToString + ", " + .stacksize.ToString + ")"
         End With
     End Function
 
