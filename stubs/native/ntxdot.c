@@ -456,16 +456,22 @@ short ntxCopyRtData(int source, void *from, int target, void *to, uint32_t len)
 }
 
 /* ---- ports ---- */
+static object *find_port(uint16_t id)
+{
+    for (int i = 1; i < MAX_OBJECTS; i++)
+        if (objects[i] && objects[i]->type == T_PORT && objects[i]->port_id == id)
+            return objects[i];
+    return NULL;
+}
+
 int ntxCreateRtPort(int loc, const char *service, unsigned short portId, unsigned short maxTransactions,
                     unsigned short flags, uint32_t heapSize)
 {
     object *o;
     pthread_mutex_lock(&lock);
-    for (int i = 1; i < MAX_OBJECTS; i++) {
-        if (portId && objects[i] && objects[i]->type == T_PORT && objects[i]->port_id == portId) {
-            pthread_mutex_unlock(&lock);
-            return fail(E_CONTEXT);
-        }
+    if (portId && find_port(portId)) {
+        pthread_mutex_unlock(&lock);
+        return fail(E_CONTEXT);
     }
     int handle = create(loc, T_PORT, &o);
     if (handle != -1) {
@@ -537,18 +543,15 @@ static int deliver(int port, GENADDR *to, const uint8_t *control, uint16_t contr
                    uint32_t size, uint16_t flags, uint16_t trans)
 {
     short status = E_OK;
-    object *from = get(port, T_PORT, &status), *dest = NULL;
-    for (int i = 1; from && to && i < MAX_OBJECTS && !dest; i++)
-        if (objects[i] && objects[i]->type == T_PORT && objects[i]->port_id == to->port)
-            dest = objects[i];
+    object *from = get(port, T_PORT, &status), *dest = from && to ? find_port(to->port) : NULL, *sink;
     if (!from)
         return fail(status);
     if (!dest || control_len > sizeof ((message *)0)->control)
         return fail(!dest ? E_EXIST : E_LIMIT);
     if (flags == RESPONSE_MESSAGE && !open_transaction(dest, trans))
         return fail(E_EXIST);
-    if (dest->sink && get(dest->sink, T_PORT, &status))
-        dest = get(dest->sink, T_PORT, &status);
+    if (dest->sink && (sink = get(dest->sink, T_PORT, &status)) != NULL)
+        dest = sink;
     message *m = calloc(1, sizeof(message)), **tail = &dest->queue;
     m->flags = flags;
     m->trans = trans;
