@@ -23,8 +23,8 @@ Public Class MenuDlg
 
     ''' <summary>
     ''' STEPINFO is a class, so setting iType, sType and name here also changes the caller's object.
-    ''' The new row always goes at the end, and its second column holds the type text that the Type
-    ''' sort uses.
+    ''' The new row goes at the end, or in sort order once a column header was clicked, so its second
+    ''' column gets the type text that the Type sort uses before the row is inserted.
     ''' </summary>
     Public Sub AddToElements(ByVal nType As Integer, ByVal name As String, ByVal pStep As STEPINFO)
         pStep.iType = nType
@@ -36,8 +36,8 @@ Public Class MenuDlg
         NewItem.si = pStep
         Dim nIndex As Integer
         nIndex = IDC_ELEMENTS.Items.Count
+        NewItem.SubItems.Add(pStep.sType)
         IDC_ELEMENTS.Items.Insert(nIndex, NewItem)
-        IDC_ELEMENTS.Items.Item(nIndex).SubItems.Add(pStep.sType)
     End Sub
 
     Private Sub Dlg_ADD_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles IDC_ADD.Click

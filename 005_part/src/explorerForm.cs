@@ -119,8 +119,15 @@ public class explorerForm : System.Windows.Forms.Form {
                 child.Tag = node;
                 m_rootNode.Nodes.Add(child);            
 
-                //Add a default empty node so + shows up in UI
+                //Add a default empty node so + shows up in UI; it is tagged like the no-host
+                //placeholder of treeView_AfterExpand, since the mouse handler reads every Tag
+                nodeInfo defaultInfo = new nodeInfo();
                 defaultChild = new TreeNode(noHostString,1,1);
+                defaultInfo.nodeName = "";
+                defaultInfo.nodeAddr = "";
+                defaultInfo.nodeState = "";
+                defaultInfo.isClickable = false;
+                defaultChild.Tag = defaultInfo;
                 child.Nodes.Add(defaultChild);
             }
             m_nodeListMutex.ReleaseMutex();        
@@ -294,9 +301,13 @@ public class explorerForm : System.Windows.Forms.Form {
         }
 
         private void explorerUpdate () {
+            // The rescan's own expansion of the root must not set off another rescan.
+            bool wasRefreshing = m_isRefreshing;
+            m_isRefreshing = true;
             treeViewInit();
             treeViewPopulate();
             treeViewFinalize();
+            m_isRefreshing = wasRefreshing;
         }
 
         /// <summary>
@@ -420,18 +431,19 @@ public class explorerForm : System.Windows.Forms.Form {
 
         /// <summary>
         /// Expanding the root triggers a rescan, with m_isRefreshing blocking re-entry while the
-        /// rescan redraws the tree. Expanding a real-time node lists its reachable hosts.
+        /// rescan redraws the tree. Expanding a real-time node lists its reachable hosts. The node
+        /// expanded is e.Node, since the mouse-down that sets e.Node comes after it.
         /// </summary>
         private void treeView_AfterExpand(Object sender, System.Windows.Forms.TreeViewEventArgs e) {
           
           TreeNode childNode;
           ArrayList ntxNodeList = new ArrayList();
-          if(m_mySelectedNode != null) {
+          if(e.Node != null) {
             int i = 1;
             int result;
 
             nodeInfo child;
-            nodeInfo current = (nodeInfo) m_mySelectedNode.Tag;
+            nodeInfo current = (nodeInfo) e.Node.Tag;
 
             IPHostEntry host;
             
@@ -446,7 +458,7 @@ public class explorerForm : System.Windows.Forms.Form {
               StringBuilder ntxReturnString = new StringBuilder(128);
               StringBuilder controller = new StringBuilder(128);
 
-              m_mySelectedNode.Nodes.Clear();
+              e.Node.Nodes.Clear();
 
               // Index 0 returns the current controller. Indexes 1, 2 and so on return reachable
               // hosts until the call returns something other than E_OK, for example E_TIME.
@@ -484,7 +496,7 @@ public class explorerForm : System.Windows.Forms.Form {
                 defaultInfo.nodeState = "";
                 defaultInfo.isClickable = false;
                 childNode.Tag = defaultInfo;
-                m_mySelectedNode.Nodes.Add(childNode);
+                e.Node.Nodes.Add(childNode);
               }
               else {
                 m_nodeListMutex.WaitOne();
@@ -500,7 +512,7 @@ public class explorerForm : System.Windows.Forms.Form {
                     ntxNode.isController = true;
                   }
 
-                  m_mySelectedNode.Nodes.Add(childNode);
+                  e.Node.Nodes.Add(childNode);
                 }
                 m_nodeListMutex.ReleaseMutex();
               }

@@ -2,7 +2,8 @@
 // project entries and .vcproj files become objects behind the served EnvDTE and VCProjectEngine
 // interfaces (one RealProxy maps their property gets and sets onto the XML and handles the few
 // methods that are called), loads an add-in from its .AddIn file and runs its command, or runs a
-// macro. Text written to an output pane or the command window goes to standard output.
+// macro. Text written to the command window goes to standard output, that of an output pane too,
+// after the pane's name in brackets.
 //
 // Leaving it closes the solution, saving what changed.
 //
@@ -126,17 +127,16 @@ namespace VsHost
 
         private class Entry
         {
-            public string Type, Name, Path, Guid;
+            public string Type, Name, Path, Guid, Line;
             public XmlDocument Document;
             public bool Changed;
             public Project Project;
         }
 
         public readonly _DTE DTE;
-        private string m_solution = "";
+        private string m_solution = "", m_text = "";
         private bool m_solutionChanged;
         private List<Entry> m_projects = new List<Entry>(), m_opened = new List<Entry>();
-        private string[] m_header = new string[0], m_footer = new string[0];
         private readonly List<string> m_selected = new List<string>();
         private readonly Dictionary<string, IDTCommandTarget> m_commands = new Dictionary<string, IDTCommandTarget>();
         private readonly Window m_outputWindow, m_commandWindow, m_otherWindow;
@@ -189,13 +189,11 @@ namespace VsHost
 
         private Window NewWindow(string kind, object inside)
         {
-            Dictionary<string, object> state = new Dictionary<string, object>();
             return Dispatch.Make<Window>((name, args) =>
             {
                 if (name == "get_ObjectKind") return kind;
                 if (name == "get_Object") return inside;
-                if (name == "set_Visible") { state["Visible"] = args[0]; return null; }
-                if (name == "get_Visible") return state.ContainsKey("Visible") && (bool)state["Visible"];
+                if (name == "set_Visible") return null;
                 throw new NotImplementedException(name);
             });
         }
@@ -208,7 +206,7 @@ namespace VsHost
                 {
                     case "get_Name": return paneName;
                     case "Activate": return null;
-                    case "OutputString": Console.Write(args[0]); return null;
+                    case "OutputString": Console.Write("[" + paneName + "] " + args[0]); return null;
                 }
                 throw new NotImplementedException(name);
             });
@@ -230,19 +228,15 @@ namespace VsHost
         public void Open(string path)
         {
             m_solution = Path.GetFullPath(path);
-            string[] lines = File.ReadAllLines(m_solution);
-            int first = Array.FindIndex(lines, l => l.StartsWith("Project("));
-            int global = Array.FindIndex(lines, l => l.Trim() == "Global");
-            m_header = lines.Take(first < 0 ? (global < 0 ? lines.Length : global) : first).ToArray();
-            m_footer = global < 0 ? new string[0] : lines.Skip(global).ToArray();
+            m_text = File.ReadAllText(m_solution);
             m_projects = new List<Entry>();
             m_opened = new List<Entry>();
             Regex entry = new Regex("^Project\\(\"(?<type>[^\"]*)\"\\)\\s*=\\s*\"(?<name>[^\"]*)\",\\s*\"(?<path>[^\"]*)\",\\s*\"(?<guid>[^\"]*)\"");
-            foreach (string line in lines)
+            foreach (string line in m_text.Split('\n'))
             {
                 Match m = entry.Match(line);
                 if (m.Success)
-                    Add(m.Groups["type"].Value, m.Groups["name"].Value, m.Groups["path"].Value, m.Groups["guid"].Value);
+                    Add(m.Groups["type"].Value, m.Groups["name"].Value, m.Groups["path"].Value, m.Groups["guid"].Value).Line = line.TrimEnd('\r');
             }
         }
 
@@ -301,14 +295,25 @@ namespace VsHost
             if (!m_solutionChanged)
                 return;
             m_solutionChanged = false;
-            List<string> lines = new List<string>(m_header);
-            foreach (Entry e in m_projects)
+            // Only the entries of removed and added projects change; the rest stays as it was read.
+            string newline = m_text.Contains("\r\n") ? "\r\n" : "\n";
+            List<string> lines = new List<string>();
+            bool removed = false;
+            foreach (string line in m_text.Split(new[] { newline }, StringSplitOptions.None))
             {
-                lines.Add("Project(\"" + e.Type + "\") = \"" + e.Name + "\", \"" + e.Path.Replace('/', '\\') + "\", \"" + e.Guid + "\"");
-                lines.Add("EndProject");
+                removed |= m_opened.Any(p => p.Line == line && !m_projects.Contains(p));
+                if (!removed)
+                    lines.Add(line);
+                else if (line.Trim() == "EndProject")
+                    removed = false;
             }
-            lines.AddRange(m_footer);
-            File.WriteAllLines(m_solution, lines);
+            int at = lines.FindIndex(l => l.Trim() == "Global");
+            foreach (Entry e in m_projects.Where(p => p.Line == null))
+            {
+                lines.Insert(at < 0 ? lines.Count : at++, "Project(\"" + e.Type + "\") = \"" + e.Name + "\", \"" + e.Path.Replace('/', '\\') + "\", \"" + e.Guid + "\"");
+                lines.Insert(at < 0 ? lines.Count : at++, "EndProject");
+            }
+            File.WriteAllText(m_solution, string.Join(newline, lines));
         }
 
         // ---- projects ----
@@ -335,7 +340,7 @@ namespace VsHost
             Action changed = () => e.Changed = true;
             Func<string, object[], object> attributes = Dispatch.Attributes(root, changed);
             XmlElement files = root["Files"] ?? (XmlElement)root.AppendChild(e.Document.CreateElement("Files"));
-            Func<IList> fileList = () => files.GetElementsByTagName("File").Cast<XmlElement>().Select(f => NewFile(e, f)).ToList();
+            Func<IList> fileList = () => files.GetElementsByTagName("File").Cast<XmlElement>().Select(f => NewFile(f)).ToList();
             object filesCollection = Collection.Make<IVCCollection>(fileList, o => ((VCFile)o).Name);
             object configurations = Collection.Make<IVCCollection>(
                 () => root.GetElementsByTagName("Configuration").Cast<XmlElement>().Select(c => NewConfiguration(c, changed)).ToList(),
@@ -352,7 +357,7 @@ namespace VsHost
                         file.SetAttribute("RelativePath", ".\\" + Path.GetFileName((string)args[0]));
                         files.AppendChild(file);
                         changed();
-                        return NewFile(e, file);
+                        return NewFile(file);
                     case "RemoveFile":
                         XmlElement gone = files.GetElementsByTagName("File").Cast<XmlElement>()
                             .FirstOrDefault(f => Path.GetFileName(f.GetAttribute("RelativePath").Replace('\\', '/')) == ((VCFile)args[0]).Name);
@@ -363,19 +368,11 @@ namespace VsHost
             });
         }
 
-        private VCFile NewFile(Entry e, XmlElement file)
+        private VCFile NewFile(XmlElement file)
         {
             string relative = file.GetAttribute("RelativePath").Replace('\\', '/');
             return Dispatch.Make<VCFile>((name, args) =>
-            {
-                switch (name)
-                {
-                    case "get_Name": return Path.GetFileName(relative);
-                    case "get_RelativePath": return file.GetAttribute("RelativePath");
-                    case "get_FullPath": return Path.GetFullPath(Path.Combine(Path.GetDirectoryName(FullPath(e)), relative));
-                }
-                throw new NotImplementedException(name);
-            });
+                name == "get_Name" ? Path.GetFileName(relative) : throw new NotImplementedException(name));
         }
 
         private VCConfiguration NewConfiguration(XmlElement configuration, Action changed)
@@ -406,7 +403,7 @@ namespace VsHost
                 throw new NotImplementedException(name);
             string full = ((AddIn)args[0]).ProgID + "." + args[1];
             m_commands[full] = (IDTCommandTarget)((AddIn)args[0]).Object;
-            return Dispatch.Make<Command>((n, a) => n == "get_Name" ? full : throw new NotImplementedException(n));
+            return null;
         }
 
         public void ExecuteCommand(string name, string arguments)
@@ -450,9 +447,7 @@ namespace VsHost
                 switch (name)
                 {
                     case "get_ProgID": return className;
-                    case "get_Name": return className;
                     case "get_Object": return addIn;
-                    case "get_Connected": return true;
                 }
                 throw new NotImplementedException(name);
             });

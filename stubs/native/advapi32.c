@@ -39,12 +39,9 @@ intptr_t RegOpenKey(intptr_t key, const char *subKey, intptr_t *result)
     struct stat st;
 
     *result = 0;
-    if ((int32_t)key == HKEY_LOCAL_MACHINE)
-        snprintf(path, sizeof path, "%s/LocalMachine", store ? store : "/etc/mono/registry");
-    else if (key_path(key))
-        snprintf(path, sizeof path, "%s", key_path(key));
-    else
+    if ((int32_t)key != HKEY_LOCAL_MACHINE)
         return ERROR_INVALID_HANDLE;
+    snprintf(path, sizeof path, "%s/LocalMachine", store ? store : "/etc/mono/registry");
     size_t n = strlen(path);
     if (subKey && *subKey && n + 1 < sizeof path) {
         path[n++] = '/';
@@ -64,19 +61,6 @@ intptr_t RegOpenKey(intptr_t key, const char *subKey, intptr_t *result)
     }
     pthread_mutex_unlock(&lock);
     return *result ? ERROR_SUCCESS : ERROR_INVALID_HANDLE;
-}
-
-intptr_t RegCloseKey(intptr_t key)
-{
-    pthread_mutex_lock(&lock);
-    int i = (int)key - 1;
-    int found = key_path(key) != NULL;
-    if (found) {
-        free(keys[i]);
-        keys[i] = NULL;
-    }
-    pthread_mutex_unlock(&lock);
-    return found ? ERROR_SUCCESS : ERROR_INVALID_HANDLE;
 }
 
 #define WATCHED (IN_CREATE | IN_DELETE | IN_MODIFY | IN_CLOSE_WRITE | IN_MOVED_FROM | IN_MOVED_TO | IN_ATTRIB)
@@ -120,6 +104,7 @@ static void *notify_thread(void *arg)
     return NULL;
 }
 
+/* The watcher asks for an asynchronous notification: a thread waits for the change. */
 long RegNotifyChangeKeyValue(intptr_t key, int watchSubTree, int32_t notifyFilter, intptr_t regEvent, int async)
 {
     const char *path = key_path(key);
@@ -129,10 +114,6 @@ long RegNotifyChangeKeyValue(intptr_t key, int watchSubTree, int32_t notifyFilte
     n->fd = inotify_init();
     n->event = regEvent;
     watch_tree(n->fd, path, watchSubTree);
-    if (!async) {
-        notify_thread(n);
-        return ERROR_SUCCESS;
-    }
     pthread_t thread;
     pthread_create(&thread, NULL, notify_thread, n);
     pthread_detach(thread);

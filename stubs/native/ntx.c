@@ -128,15 +128,6 @@ int ntxGetRtNodeByName(const char *rtNodeName, char *rtNodeAddr, int rtNodeAddrL
     return E_OK;
 }
 
-int ntxGetRtNodeByAddr(const char *rtNodeAddr, char *rtNodeName, int rtNodeNameLen)
-{
-    struct node node;
-    if (!find_node(rtNodeAddr, &node))
-        return E_EXIST;
-    copy_out(rtNodeName, node.alternate[0] ? node.alternate : node.name, rtNodeNameLen);
-    return E_OK;
-}
-
 /* Tag 0 gives the node's controller ("" when it has none); 1, 2 and on the hosts that reach it,
  * then E_TIME. */
 int ntxGetRtNodeController(const char *rtNodeName, int nodeTag, char *ntxNodeName, int ntxNodeNameLen)

@@ -99,11 +99,13 @@ public class ExplorerFormTests : IDisposable
 		WriteNode("rtnode9", 0, "ACTIVE");
 		Pump(() => Node("rtnode9") == null);
 
+		TreeNode before = Node("rtnode1");
 		((MenuItem)Field("fileMenuRefresh")).PerformClick();
-		Assert.Equal(3, Root.Nodes.Count);
-		Click(Root);
+		Assert.NotSame(before, Node("rtnode1"));
+		before = Node("rtnode1");
 		Root.Collapse();
 		Root.Expand();
+		Assert.NotSame(before, Node("rtnode1"));
 		Assert.Equal(3, Root.Nodes.Count);
 		Directory.Delete(Path.Combine(nodesDir, "rtnode9"), true);
 	}
@@ -111,18 +113,25 @@ public class ExplorerFormTests : IDisposable
 	[Fact]
 	public void ExpandingANodeListsItsHostsOrNone()
 	{
+		TreeNode node = Node("rtnode1");
+		node.Expand();
+		Assert.Equal(2, node.Nodes.Count);
+		Assert.All(node.Nodes.Cast<TreeNode>(), host => Assert.Equal(3, host.ImageIndex));
+
 		TreeNode offline = Node("rtnode3");
-		Click(offline);
 		offline.Expand();
 		Assert.Single(offline.Nodes);
 		Assert.Equal("No Ntx Host Detected", offline.Nodes[0].Text);
 		Assert.Null(PopupItem(offline.Nodes[0]));
+	}
 
+	[Fact]
+	public void ClickingThePlaceholderOfANodeNotYetListedIsHarmless()
+	{
+		tree.AfterExpand -= (TreeViewEventHandler)Delegate.CreateDelegate(typeof(TreeViewEventHandler), form, "treeView_AfterExpand");
 		TreeNode node = Node("rtnode1");
-		Click(node);
 		node.Expand();
-		Assert.Equal(2, node.Nodes.Count);
-		Assert.All(node.Nodes.Cast<TreeNode>(), host => Assert.Equal(3, host.ImageIndex));
+		Assert.Null(PopupItem(node.Nodes[0]));
 	}
 
 	[Fact]

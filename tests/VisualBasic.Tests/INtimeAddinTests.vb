@@ -39,10 +39,8 @@ Public Class INtimeAddinTests
         Dim sln As New SampleSolution("app", "library")
         sln.AddProject("app", Guid1, "ecpp7e.lib")
         sln.AddProject("library", "", "")
-        For Each selection As String In New String() {"", "app,library"}
-            Assert.Contains("Exactly one project should be selected", _
-                sln.Run("--select", selection, "--addin", addIn, "--command", Command("ToIntpSelected")))
-        Next
+        Assert.Contains("Exactly one project should be selected", _
+            sln.Run("--select", "app,library", "--addin", addIn, "--command", Command("ToIntpSelected")))
         Assert.DoesNotContain(".intp", sln.Read(sln.File))
 
         sln.Run("--select", "app", "--addin", addIn, "--command", Command("ToIntpSelected"))

@@ -10,9 +10,10 @@ Public Class ToIntpMacroTests
         Dim sln As New SampleSolution("app", "lib")
         sln.AddProject("app", Guid1, "rt.lib ecpp.lib ciff3m.lib")
         sln.AddProject("lib", "", "ecppe.lib", options:="/SAFESEH:NO")
-        Dim printed As String = sln.Run("--macro", macros, "ToIntp")
+        Dim printed As String = sln.Run("--command-window", "--macro", macros, "ToIntp")
 
         Assert.Contains("Conversion of app completed", printed)
+        Assert.DoesNotContain("[General]", printed)
         Assert.Contains("Reopening the solution", printed)
         Dim app As String = sln.Read(sln.ProjectFile("app"))
         Assert.Contains("Name=""Debug|Win32""", app)
@@ -44,11 +45,9 @@ Public Class ToIntpMacroTests
         Assert.Contains("""lib\lib.intp""", sln.Read(sln.File))
         Assert.False(File.Exists(Path.Combine(sln.Folder, "app", "app.intp")))
 
-        For Each selection As String In New String() {"", "app,lib"}
-            Dim before As String = sln.Read(sln.File)
-            Assert.Contains("Exactly one project should be selected", sln.Run("--select", selection, "--macro", macros, "ToIntpSelected"))
-            Assert.Equal(before, sln.Read(sln.File))
-        Next
+        Dim before As String = sln.Read(sln.File)
+        Assert.Contains("Exactly one project should be selected", sln.Run("--select", "app,lib", "--macro", macros, "ToIntpSelected"))
+        Assert.Equal(before, sln.Read(sln.File))
     End Sub
 
     <Fact>

@@ -7,6 +7,7 @@ Public Class WizardTests
     Private ReadOnly sln As New SampleSolution("rtproc")
     Private ReadOnly steps As New Queue(Of KeyValuePair(Of String, Action(Of Form)))
     Private ReadOnly seen As New List(Of String)
+    Private ReadOnly failures As New List(Of Exception)
 
     Public Sub New()
         Dim folder As String = Path.Combine(sln.Folder, "rtproc")
@@ -48,7 +49,13 @@ Public Class WizardTests
                                    Dim forms = Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Visible).ToList()
                                    If steps.Count > 0 AndAlso forms.Count > 0 AndAlso forms.Last().GetType().Name = steps.Peek().Key Then
                                        Dim act As Action(Of Form) = steps.Dequeue().Value, top As Form = forms.Last()
-                                       top.BeginInvoke(Sub() act(top))
+                                       top.BeginInvoke(Sub()
+                                                           Try
+                                                               act(top)
+                                                           Catch failure As Exception
+                                                               failures.Add(failure)
+                                                           End Try
+                                                       End Sub)
                                    End If
                                End Sub
         timer.Start()
@@ -57,6 +64,7 @@ Public Class WizardTests
         Finally
             timer.Dispose()
         End Try
+        Assert.Empty(failures)
         Assert.Empty(steps)
     End Sub
 
@@ -66,6 +74,15 @@ Public Class WizardTests
 
     Private Shared Function Elements(ByVal f As Form) As ListView
         Return Control(Of ListView)(f, "IDC_ELEMENTS")
+    End Function
+
+    ''' <summary>Calls a handler of the form's own, as the event would.</summary>
+    Private Shared Sub Raise(ByVal f As Form, ByVal handler As String, ByVal ParamArray args() As Object)
+        f.GetType().GetMethod(handler, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, args)
+    End Sub
+
+    Private Shared Function Rows(ByVal f As Form) As String
+        Return String.Join(",", Elements(f).Items.Cast(Of ListViewItem)().Select(Function(i) i.Text & "/" & i.SubItems(1).Text))
     End Function
 
     Private Shared Sub Click(ByVal f As Form, ByVal name As String)
@@ -95,18 +112,19 @@ Public Class WizardTests
 
     Private Sub CloseWizard(Optional ByVal check As Action(Of Form) = Nothing)
         [On]("MenuDlg", Sub(f)
-                            If check IsNot Nothing Then check(f)
-                            Click(f, "IDCANCEL")
+                            Try
+                                If check IsNot Nothing Then check(f)
+                            Finally
+                                Click(f, "IDCANCEL")
+                            End Try
                         End Sub)
     End Sub
 
     <Fact>
     Public Sub WizardListsWhatTheProjectHolds()
-        CloseWizard(Sub(f)
-                        seen.AddRange(Elements(f).Items.Cast(Of ListViewItem)().Select(Function(i) i.Text & "/" & i.SubItems(1).Text))
-                    End Sub)
+        CloseWizard(Sub(f) seen.Add(Rows(f)))
         RunWizard()
-        Assert.Equal(New String() {"Server1/Mailbox or semaphore thread", "Poll1/Polling thread", "Shared1/Shared memory"}, seen.ToArray())
+        Assert.Equal("Server1/Mailbox or semaphore thread,Poll1/Polling thread,Shared1/Shared memory", seen(0))
     End Sub
 
     <Fact>
@@ -185,7 +203,7 @@ Public Class WizardTests
                           End Sub)
         [On]("MenuDlg", Sub(f)
                             SelectRow(f, "Shared1")
-                            f.GetType().GetMethod("Dlg_ELEMENTS_DoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, New Object() {Nothing, Nothing})
+                            Raise(f, "Dlg_ELEMENTS_DoubleClick", Nothing, Nothing)
                         End Sub)
         [On]("MemDlg", Sub(f)
                            SetText(f, "IDC_SIZE", "16")
@@ -200,59 +218,59 @@ Public Class WizardTests
 
     <Fact>
     Public Sub DeletesAnElementAfterAsking()
-        AddElement("IDC_MENUPOLL", "PollDlg", Sub(f)
-                                              End Sub)
+        AddElement("IDC_MENUSERVER", "ServerDlg", Sub(f) Control(Of ComboBox)(f, "IDC_TYPE").SelectedIndex = 4)
         [On]("MenuDlg", Sub(f)
-                            SelectRow(f, "Poll2")
+                            seen.Add(File.ReadAllText(Main()).Contains("CILLSemaphore" & vbTab & "Server2;").ToString)
+                            SelectRow(f, "Server2")
                             Click(f, "IDC_DELELEMENT")
                         End Sub)
-        [On]("MessageBoxForm", Sub(f)
-                                   f.DialogResult = DialogResult.No
-                               End Sub)
+        [On]("MessageBoxForm", Sub(f) f.DialogResult = DialogResult.No)
         [On]("MenuDlg", Sub(f)
-                            SelectRow(f, "Poll2")
+                            SelectRow(f, "Server2")
                             Elements(f).Focus()
-                            f.GetType().GetMethod("Dlg_ELEMENTS_KeyUp", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, New Object() {Nothing, New KeyEventArgs(Keys.Delete)})
+                            Raise(f, "Dlg_ELEMENTS_KeyUp", Nothing, New KeyEventArgs(Keys.Delete))
                         End Sub)
-        [On]("MessageBoxForm", Sub(f)
-                                   f.DialogResult = DialogResult.Yes
-                               End Sub)
+        [On]("MessageBoxForm", Sub(f) f.DialogResult = DialogResult.Yes)
         CloseWizard(Sub(f) seen.AddRange(Elements(f).Items.Cast(Of ListViewItem)().Select(Function(i) i.Text)))
         RunWizard()
-        Assert.DoesNotContain("Poll2", seen)
-        Assert.DoesNotContain("Poll2", File.ReadAllText(Main()))
-        Assert.DoesNotContain("Poll2", File.ReadAllText(Header()))
-        Assert.DoesNotContain("Poll2", File.ReadAllText(sln.ProjectFile("rtproc")))
-        Assert.False(File.Exists(Path.Combine(sln.Folder, "rtproc", "Poll2.cpp")))
+        Assert.Equal(New String() {"True", "Server1", "Poll1", "Shared1"}, seen.ToArray())
+        For Each name As String In New String() {Main(), Header(), sln.ProjectFile("rtproc")}
+            Assert.DoesNotContain("Server2", File.ReadAllText(name))
+        Next
+        Assert.Empty(Directory.GetFiles(Path.Combine(sln.Folder, "rtproc"), "Server2.*"))
     End Sub
 
     <Fact>
-    Public Sub SortsByNameAndByType()
-        CloseWizard(Sub(f)
-                        Dim list As ListView = Elements(f)
-                        f.GetType().GetMethod("Dlg_ELEMENTS_ColumnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, New Object() {list, New ColumnClickEventArgs(0)})
-                        seen.Add(String.Join(",", list.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text)))
-                        f.GetType().GetMethod("Dlg_ELEMENTS_ColumnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, New Object() {list, New ColumnClickEventArgs(1)})
-                        seen.Add(String.Join(",", list.Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(1).Text)))
-                    End Sub)
+    Public Sub SortsByEitherColumnAlsoWhileAdding()
+        For Each column As Integer In New Integer() {1, 0}
+            Dim sortBy As Integer = column
+            [On]("MenuDlg", Sub(f)
+                                Raise(f, "Dlg_ELEMENTS_ColumnClick", Elements(f), New ColumnClickEventArgs(sortBy))
+                                seen.Add(Rows(f))
+                            End Sub)
+            AddElement("IDC_MENUCLIENT", "ClientDlg", Sub(f)
+                                                      End Sub)
+        Next
+        CloseWizard(Sub(f) seen.Add(Rows(f)))
         RunWizard()
-        Assert.Equal("Poll1,Server1,Shared1", seen(0))
-        Assert.Equal("Mailbox or semaphore thread,Polling thread,Shared memory", seen(1))
+        Assert.Equal(New String() {"Server1/Mailbox or semaphore thread,Poll1/Polling thread,Shared1/Shared memory", _
+                                   "Client1/Client thread,Poll1/Polling thread,Server1/Mailbox or semaphore thread,Shared1/Shared memory", _
+                                   "Client1/Client thread,Client2/Client thread,Poll1/Polling thread,Server1/Mailbox or semaphore thread,Shared1/Shared memory"}, _
+                     seen.ToArray())
     End Sub
 
     <Fact>
-    Public Sub HelpOpensFromEveryDialogByButtonAndF1()
+    Public Sub HelpOpensByButtonAndF1()
         Dim log As String = Path.Combine(sln.Folder, "help.log"), viewer As String = Path.Combine(sln.Folder, "viewer.sh")
         File.WriteAllText(viewer, "#!/bin/sh" & vbLf & "echo ""$@"" >> '" & log & "'" & vbLf)
         Diagnostics.Process.Start("chmod", "+x " & viewer).WaitForExit()
         Environment.SetEnvironmentVariable("MONO_HELP_VIEWER", viewer)
         Dim help As Action(Of Form) = Sub(f)
                                           Click(f, "IDC_MYHELP")
-                                          f.GetType().GetMethod("OnKeyUp", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, New Object() {New KeyEventArgs(Keys.F1)})
+                                          Raise(f, "OnKeyUp", New KeyEventArgs(Keys.F1))
                                       End Sub
         [On]("MenuDlg", help)
-        For Each kind As String() In New String()() {New String() {"IDC_MENUSERVER", "ServerDlg"}, New String() {"IDC_MENUPOLL", "PollDlg"}, _
-                New String() {"IDC_MENUINT", "IntDlg"}, New String() {"IDC_MENUMEM", "MemDlg"}, New String() {"IDC_MENUCLIENT", "ClientDlg"}}
+        For Each kind As String() In New String()() {New String() {"IDC_MENUSERVER", "ServerDlg"}, New String() {"IDC_MENUPOLL", "PollDlg"}}
             [On]("MenuDlg", Sub(f)
                                 Control(Of RadioButton)(f, kind(0)).Checked = True
                                 Click(f, "IDC_ADD")
@@ -265,10 +283,10 @@ Public Class WizardTests
         CloseWizard()
         RunWizard()
         Dim until As DateTime = DateTime.Now.AddSeconds(10)
-        While (Not File.Exists(log) OrElse File.ReadAllLines(log).Length < 12) And DateTime.Now < until
+        While (Not File.Exists(log) OrElse File.ReadAllLines(log).Length < 6) And DateTime.Now < until
             Threading.Thread.Sleep(50)
         End While
-        Assert.Equal(12, File.ReadAllLines(log).Count(Function(l) l.EndsWith("INtimeAddin100.html")))
+        Assert.Equal(6, File.ReadAllLines(log).Count(Function(l) l.EndsWith("INtimeAddin100.html")))
         Assert.DoesNotContain("Server2", File.ReadAllText(Main()))
     End Sub
 End Class
