@@ -109,7 +109,6 @@ public class explorerForm : System.Windows.Forms.Form {
             m_nodeListMutex.WaitOne();        
 
             TreeNode child;
-            TreeNode defaultChild;
             int newIconIdx;
 
             foreach(nodeInfo node in m_nodeList) {
@@ -119,18 +118,26 @@ public class explorerForm : System.Windows.Forms.Form {
                 child.Tag = node;
                 m_rootNode.Nodes.Add(child);            
 
-                //Add a default empty node so + shows up in UI; it is tagged like the no-host
-                //placeholder of treeView_AfterExpand, since the mouse handler reads every Tag
-                nodeInfo defaultInfo = new nodeInfo();
-                defaultChild = new TreeNode(noHostString,1,1);
-                defaultInfo.nodeName = "";
-                defaultInfo.nodeAddr = "";
-                defaultInfo.nodeState = "";
-                defaultInfo.isClickable = false;
-                defaultChild.Tag = defaultInfo;
-                child.Nodes.Add(defaultChild);
+                //Add a default empty node so + shows up in UI
+                child.Nodes.Add(noHostNode());
             }
             m_nodeListMutex.ReleaseMutex();        
+        }
+
+
+        /// <summary>
+        /// The "No Ntx Host Detected" placeholder, tagged so that the popup and mouse handlers can
+        /// read its nodeInfo.
+        /// </summary>
+        private TreeNode noHostNode() {
+            nodeInfo defaultInfo= new nodeInfo();
+            TreeNode childNode = new TreeNode(noHostString,1,1);
+            defaultInfo.nodeName = "";
+            defaultInfo.nodeAddr = "";
+            defaultInfo.nodeState = "";
+            defaultInfo.isClickable = false;
+            childNode.Tag = defaultInfo;
+            return childNode;
         }
 
 
@@ -486,17 +493,9 @@ public class explorerForm : System.Windows.Forms.Form {
                   i++;
                 }
               }
-              // When no host answered, a tagged placeholder is added so that the popup and mouse
-              // handlers can read its nodeInfo.
+              // When no host answered, the tagged placeholder is added.
               if(ntxNodeList.Count == 0) {
-                nodeInfo defaultInfo= new nodeInfo();
-                childNode = new TreeNode(noHostString,1,1);
-                defaultInfo.nodeName = "";
-                defaultInfo.nodeAddr = "";
-                defaultInfo.nodeState = "";
-                defaultInfo.isClickable = false;
-                childNode.Tag = defaultInfo;
-                e.Node.Nodes.Add(childNode);
+                e.Node.Nodes.Add(noHostNode());
               }
               else {
                 m_nodeListMutex.WaitOne();

@@ -308,10 +308,12 @@ namespace VsHost
                     removed = false;
             }
             int at = lines.FindIndex(l => l.Trim() == "Global");
+            if (at < 0)
+                at = lines.Count;
             foreach (Entry e in m_projects.Where(p => p.Line == null))
             {
-                lines.Insert(at < 0 ? lines.Count : at++, "Project(\"" + e.Type + "\") = \"" + e.Name + "\", \"" + e.Path.Replace('/', '\\') + "\", \"" + e.Guid + "\"");
-                lines.Insert(at < 0 ? lines.Count : at++, "EndProject");
+                lines.Insert(at++, "Project(\"" + e.Type + "\") = \"" + e.Name + "\", \"" + e.Path.Replace('/', '\\') + "\", \"" + e.Guid + "\"");
+                lines.Insert(at++, "EndProject");
             }
             File.WriteAllText(m_solution, string.Join(newline, lines));
         }
