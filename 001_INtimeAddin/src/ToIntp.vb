@@ -23,12 +23,12 @@ Public Class ToIntp
         If extdeps Is Nothing Then
             extdeps = ""
         End If
-        ' InStr is 1-based but the String indexer is 0-based, so extdeps(i + 4) reads the
-        ' character right after the matched "ecpp7". The search runs on the lowercased copy, but
-        ' the original string is indexed.
+        ' Mid is 1-based like InStr, so Mid(extdeps, i + 5, 1) is the character right after the
+        ' matched "ecpp7", or "" when the name ends the string. The search runs on the lowercased
+        ' copy, but the original string is read.
         i = InStr(extdeps.ToLower, "ecpp7")
         If i > 0 Then
-            If UCase(extdeps(i + 4)) = "E" Then
+            If UCase(Mid(extdeps, i + 5, 1)) = "E" Then
                 compiler.ExceptionHandling = cppExceptionHandling.cppExceptionHandlingYes
             End If
         Else
@@ -36,7 +36,7 @@ Public Class ToIntp
             ' "ecpp7" into "ecpp77".
             i = InStr(extdeps.ToLower, "ecpp")
             If i > 0 Then
-                If UCase(extdeps(i + 3)) = "E" Then
+                If UCase(Mid(extdeps, i + 4, 1)) = "E" Then
                     compiler.ExceptionHandling = cppExceptionHandling.cppExceptionHandlingYes
                 End If
                 ' Left keeps the text before the match and Mid resumes right after the 4
@@ -79,13 +79,13 @@ Public Class ToIntp
         End If
         i = InStr(extdeps.ToLower, "ecpp7")
         If i > 0 Then
-            If UCase(extdeps(i + 4)) = "E" Then
+            If UCase(Mid(extdeps, i + 5, 1)) = "E" Then
                 compiler.ExceptionHandling = cppExceptionHandling.cppExceptionHandlingYes
             End If
         Else
             i = InStr(extdeps.ToLower, "ecpp")
             If i > 0 Then
-                If UCase(extdeps(i + 3)) = "E" Then
+                If UCase(Mid(extdeps, i + 4, 1)) = "E" Then
                     compiler.ExceptionHandling = cppExceptionHandling.cppExceptionHandlingYes
                 End If
                 extdeps = Left(extdeps, i - 1) & "ecpp7" & Mid(extdeps, i + 4)
@@ -201,7 +201,7 @@ Public Class ToIntp
         ' Files
         PrintLine(1, """Files""")
         PrintLine(1, "{")
-        PrintLine(1, "    """ & proj.Name & gVCProj & """")
+        PrintLine(1, "    """ & System.IO.Path.GetFileName(proj.FullName) & """")
         PrintLine(1, "    {")
         PrintLine(1, "    ""ProjRelPath"" = ""T""")
         PrintLine(1, "    }")
@@ -218,6 +218,8 @@ Public Class ToIntp
         ' Set the new project GUID
         projobj.ProjectGUID = projguid
         projobj.OwnerKey = "{D987F051-CB2C-4081-A03B-E8D10A4A0B36}"
+        ' Saved now: the changes of a project removed from the solution would be lost.
+        projobj.Save()
         Connect.MsgWin("Updating solution file " & CType(sol, EnvDTE._Solution).FullName)
         Dim projNameSav As String
         ' The name is saved before the project is removed from the solution, for use in the final
@@ -246,7 +248,8 @@ Public Class ToIntp
         Dim changed As Integer
         changed = 0
         Connect.MsgWin("")
-        For Each proj In sol.Projects
+        ' A conversion removes and adds projects, so the loop walks a copy of the collection.
+        For Each proj In sol.Projects.Cast(Of EnvDTE.Project)().ToList()
             changed += ConvertProject(sol, proj)
         Next
 

@@ -82,13 +82,13 @@ Sub ConvertDebug(ByVal cfg As Microsoft.VisualStudio.VCProjectEngine.VCConfigura
     ' rewritten to "ecpp77".
     stpos = InStr(depend.ToLower(), "ecpp7")
     If stpos > 0 Then
-        ' Chars is zero-based while InStr is one-based, so stpos + 4 is the character right after
-        ' "ecpp7". A name like "ecpp7e" overrides the No setting made above.
-        If UCase(depend.Chars(stpos + 4)) = "E" Then compiler.ExceptionHandling = CType(-1, cppExceptionHandling)
+        ' Mid is one-based like InStr, so Mid(depend, stpos + 5, 1) is the character right after
+        ' "ecpp7", or "" at the end. A name like "ecpp7e" overrides the No setting made above.
+        If UCase(Mid(depend, stpos + 5, 1)) = "E" Then compiler.ExceptionHandling = cppExceptionHandling.cppExceptionHandlingYes
     Else
         stpos = InStr(depend.ToLower(), "ecpp")
         If stpos > 0 Then
-            If UCase(depend.Chars(stpos + 3)) = "E" Then compiler.ExceptionHandling = CType(-1, cppExceptionHandling)
+            If UCase(Mid(depend, stpos + 4, 1)) = "E" Then compiler.ExceptionHandling = cppExceptionHandling.cppExceptionHandlingYes
             ' For example, "ecppe.lib" gives stpos 1 and becomes "ecpp7" + Mid(depend, 5) =
             ' "ecpp7e.lib". Only the first match is replaced, and the new text is lower case.
             depend = Left(depend, stpos - 1) + "ecpp7" + Mid(depend, stpos + 4)
@@ -142,12 +142,12 @@ Sub ConvertRelease(ByVal cfg As Microsoft.VisualStudio.VCProjectEngine.VCConfigu
 	depend = linker.AdditionalDependencies
     stpos = InStr(depend.ToLower(), "ecpp7")
     If stpos > 0 Then
-        If UCase(depend.Chars(stpos + 4)) = "E" Then compiler.ExceptionHandling = CType(-1, cppExceptionHandling)
+        If UCase(Mid(depend, stpos + 5, 1)) = "E" Then compiler.ExceptionHandling = cppExceptionHandling.cppExceptionHandlingYes
     Else
         stpos = InStr(depend.ToLower(), "ecpp")
         If stpos > 0 Then
             ' The same steps as ConvertDebug. Change both routines together.
-            If UCase(depend.Chars(stpos + 3)) = "E" Then compiler.ExceptionHandling = CType(-1, cppExceptionHandling)
+            If UCase(Mid(depend, stpos + 4, 1)) = "E" Then compiler.ExceptionHandling = cppExceptionHandling.cppExceptionHandlingYes
             depend = Left(depend, stpos - 1) + "ecpp7" + Mid(depend, stpos + 4)
             linker.AdditionalDependencies = depend
         End If
@@ -275,7 +275,7 @@ Function ConvertProject(ByVal sol As Solution, ByVal proj As Project) As Integer
     PrintLine(1, "}")
     PrintLine(1, Chr(34) + "Files" + Chr(34))
     PrintLine(1, "{")
-    PrintLine(1, "    " + Chr(34) + proj.Name + ".vcproj" + Chr(34))
+    PrintLine(1, "    " + Chr(34) + System.IO.Path.GetFileName(filename) + Chr(34))
     PrintLine(1, "    {")
     PrintLine(1, "    " + Chr(34) + "ProjRelPath" + Chr(34) + " = " + Chr(34) + "T" + Chr(34))
     PrintLine(1, "    }")
@@ -293,11 +293,16 @@ Function ConvertProject(ByVal sol As Solution, ByVal proj As Project) As Integer
     vcproj.OwnerKey = Chr(123) + Chr(68) + Chr(57) + Chr(56) + Chr(55) + Chr(70) + Chr(48) + Chr(53) + Chr(49) + Chr(45) + Chr(67) + Chr(66) + Chr(50) + Chr(67) + Chr(45) + Chr(52) + Chr(48) + Chr(56) + Chr(49) + Chr(45) + Chr(65) + Chr(48) + Chr(51) + Chr(66) + Chr(45) + Chr(69) + Chr(56) + Chr(68) + Chr(49) + Chr(48) + Chr(65) + Chr(52) + Chr(65) + Chr(48) + Chr(66) + Chr(51) + Chr(54) + Chr(125)
 
 
+    'save the changes, which a project removed from the solution would lose
+    vcproj.Save()
+
     MsgWin("Updating solution file " + sol.FullName)
+    ' The name is read before the project is removed, after which it can no longer be read.
+    Dim projName As String = proj.Name
     sol.Remove(proj)
     sol.AddFromFile(intpfile, False)
 
-    MsgWin("Conversion of " + proj.Name + " completed")
+    MsgWin("Conversion of " + projName + " completed")
     ConvertProject = 1
 
 End Function
@@ -322,7 +327,8 @@ Sub ToIntp()
     convert_count = 0
     ' Writes an empty line to separate this run's messages from earlier output.
     MsgWin("")
-    For Each proj In sol.Projects
+    ' A conversion removes and adds projects, so the loop walks a copy of the collection.
+    For Each proj In sol.Projects.Cast(Of Project)().ToList()
         convert_count = convert_count + ConvertProject(sol, proj)
     Next
 

@@ -92,9 +92,17 @@ namespace VsHost
         }
     }
 
-    /// A collection for COM's Item (1-based or by name), Count and enumeration, over a snapshot.
+    /// A collection for COM's Item (1-based or by name), Count and enumeration. Enumeration walks
+    /// the live collection by position, as COM's does: an item removed or added meanwhile shifts
+    /// what comes next.
     public static class Collection
     {
+        private static IEnumerator Walk(Func<IList> items)
+        {
+            for (int i = 0; i < items().Count; i++)
+                yield return items()[i];
+        }
+
         public static T Make<T>(Func<IList> items, Func<object, string> nameOf, Func<string, object[], object> more = null)
         {
             return Dispatch.Make<T>((name, args) =>
@@ -103,7 +111,7 @@ namespace VsHost
                 switch (name)
                 {
                     case "get_Count": return list.Count;
-                    case "GetEnumerator": return new ArrayList(list).GetEnumerator();
+                    case "GetEnumerator": return Walk(items);
                     case "Item":
                         if (args[0] is string)
                             return list.Cast<object>().FirstOrDefault(o => string.Equals(nameOf(o), (string)args[0], StringComparison.OrdinalIgnoreCase));
@@ -290,7 +298,8 @@ namespace VsHost
 
         private void Save()
         {
-            foreach (Entry e in m_opened.Where(p => p.Changed))
+            // A project removed from the solution is not saved: its unsaved changes are lost.
+            foreach (Entry e in m_projects.Where(p => p.Changed))
                 e.Document.Save(FullPath(e));
             if (!m_solutionChanged)
                 return;
@@ -325,6 +334,8 @@ namespace VsHost
             VCProject vc = e.Document == null ? null : NewVCProject(e);
             return Dispatch.Make<Project>((name, args) =>
             {
+                if (!m_projects.Contains(e))
+                    throw new InvalidOperationException("The project has been removed from the solution.");
                 switch (name)
                 {
                     case "get_Name": return e.Name;
@@ -354,6 +365,7 @@ namespace VsHost
                     case "get_ProjectFile": return FullPath(e);
                     case "get_Configurations": return configurations;
                     case "get_Files": return filesCollection;
+                    case "Save": e.Document.Save(FullPath(e)); e.Changed = false; return null;
                     case "AddFile":
                         XmlElement file = e.Document.CreateElement("File");
                         file.SetAttribute("RelativePath", ".\\" + Path.GetFileName((string)args[0]));

@@ -13,7 +13,7 @@ Public Class INtimeAddinTests
     Public Sub ToIntpSolutionConvertsEveryProject()
         Dim sln As New SampleSolution("app", "library", "done.intp")
         sln.AddProject("app", Guid1, "ecppe.lib ciff3m.lib")
-        sln.AddProject("library", "", "ecpp.lib")
+        sln.AddProject("library", "", "ecpp")
         Dim printed As String = sln.Run("--command-window", "--addin", addIn, "--command", Command("ToIntpSolution"))
         Assert.Contains("done.intp is already an .intp project, no action required", printed)
         Assert.Contains("Reopening the solution", printed)
@@ -30,6 +30,7 @@ Public Class INtimeAddinTests
 
         Dim library As String = sln.Read(sln.ProjectFile("library"))
         Assert.Contains("ExceptionHandling=""0""", library)
+        Assert.Contains("AdditionalDependencies=""ecpp7""", library)
         Assert.Matches("ProjectGUID=""\{[0-9a-f-]{36}\}""", library)
         Assert.Contains("""library\library.intp""", sln.Read(sln.File))
     End Sub

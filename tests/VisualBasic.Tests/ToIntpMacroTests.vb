@@ -24,7 +24,7 @@ Public Class ToIntpMacroTests
         Assert.Contains("""NestedProjectID"" = """ & Guid1 & """", sln.Read(Path.Combine(sln.Folder, "app", "app.intp")))
 
         Dim library As String = sln.Read(sln.ProjectFile("lib"))
-        Assert.Contains("ExceptionHandling=""-1""", library)
+        Assert.Contains("ExceptionHandling=""1""", library)
         Assert.Contains("AdditionalOptions=""/SAFESEH:NO""", library)
         Dim made As String = System.Text.RegularExpressions.Regex.Match(library, "ProjectGUID=""(\{[0-9a-f-]{36}\})""").Groups(1).Value
         Assert.Contains(made, sln.Read(Path.Combine(sln.Folder, "lib", "lib.intp")))
@@ -39,7 +39,7 @@ Public Class ToIntpMacroTests
     Public Sub ToIntpSelectedConvertsOnlyTheOneSelectedProject()
         Dim sln As New SampleSolution("app", "lib")
         sln.AddProject("app", Guid1, "ecpp7e.lib")
-        sln.AddProject("lib", "", "")
+        sln.AddProject("lib", "", "ecpp7")
         sln.Run("--select", "lib", "--macro", macros, "ToIntpSelected")
         Assert.Contains("""app\app.vcproj""", sln.Read(sln.File))
         Assert.Contains("""lib\lib.intp""", sln.Read(sln.File))
