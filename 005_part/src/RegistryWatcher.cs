@@ -75,9 +75,9 @@ class RegistryWatcher {
 
         foreach (String key in rtKeys) {
             rtKey = rtNodeKeys.OpenSubKey(key);
-            // The casts require both DWORD values. If either is missing, the null unboxing throws.
-            is_passive = (Int32) rtKey.GetValue("Passive Connect");
-            is_zero_config = (Int32) rtKey.GetValue("Zero Config");
+            // A missing DWORD value reads as 0: the node is not passive, or not zero-config.
+            is_passive = (Int32) rtKey.GetValue("Passive Connect", 0);
+            is_zero_config = (Int32) rtKey.GetValue("Zero Config", 0);
 
             // Only passive-connect nodes are listed. Zero-config nodes show their Alternate Name
             // when it is present and fall back to the key name otherwise.

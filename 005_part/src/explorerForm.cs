@@ -318,8 +318,8 @@ public class explorerForm : System.Windows.Forms.Form {
         }
 
         /// <summary>
-        /// Selection is tracked by mouse position. m_rtNode keeps the last real-time node clicked,
-        /// and nodeConnect and nodeDisconnect recolour its children.
+        /// Selection is tracked by mouse position. m_rtNode keeps the last real-time node clicked;
+        /// nodeConnect and nodeDisconnect recolour the children of the clicked host's own parent.
         /// </summary>
         private void treeView_MouseDown(Object sender, System.Windows.Forms.MouseEventArgs e) {
 
@@ -335,7 +335,7 @@ public class explorerForm : System.Windows.Forms.Form {
 
         /// <summary>
         /// Recolours the tree only when ntx reports E_OK. All host children are cleared first, then
-        /// the clicked host is highlighted.
+        /// the clicked host is highlighted and marked as the controller.
         /// </summary>
         private void nodeConnect (String rtNode, String ntxNode) {
 
@@ -344,12 +344,13 @@ public class explorerForm : System.Windows.Forms.Form {
 
             result = ntxSetRtNodeController(rtNode, ntxNode, PreviousController,128);
             if(result == E_OK){
-              // These colours change, but isController on the nodeInfo objects does not, so the
-              // menu text stays as it was until the node is expanded again.
-              foreach(TreeNode node in m_rtNode.Nodes) {
+              // isController changes with the colours, so the menu offers what each host now needs.
+              foreach(TreeNode node in m_mySelectedNode.Parent.Nodes) {
                 node.BackColor = m_notControllerColor;
+                ((nodeInfo)node.Tag).isController = false;
               }
               m_mySelectedNode.BackColor=m_controllerColor;
+              ((nodeInfo)m_mySelectedNode.Tag).isController = true;
             }
 
         }
@@ -358,10 +359,13 @@ public class explorerForm : System.Windows.Forms.Form {
 
             StringBuilder PreviousController = new StringBuilder(128);
 
-            // An empty controller name means no controlling host.
-            ntxSetRtNodeController(rtNode, "", PreviousController,128);
-            foreach(TreeNode node in m_rtNode.Nodes) {
-              node.BackColor = m_notControllerColor;
+            // An empty controller name means no controlling host. The tree changes only when ntx
+            // reports E_OK.
+            if(ntxSetRtNodeController(rtNode, "", PreviousController,128) == E_OK) {
+              foreach(TreeNode node in m_mySelectedNode.Parent.Nodes) {
+                node.BackColor = m_notControllerColor;
+                ((nodeInfo)node.Tag).isController = false;
+              }
             }
 
         }

@@ -92,6 +92,8 @@ public class ExplorerFormTests : IDisposable
 	[Fact]
 	public void FollowsRegistryChangesAndRefreshes()
 	{
+		Directory.CreateDirectory(Path.Combine(nodesDir, "rtnode8"));
+		File.WriteAllText(Path.Combine(nodesDir, "rtnode8", "values.xml"), "<values><value name=\"Node State\" type=\"string\">ACTIVE</value></values>");
 		WriteNode("rtnode9", 1, "STRANGE");
 		Pump(() => Node("rtnode9") != null);
 		Assert.Equal(5, Node("rtnode9").ImageIndex);
@@ -108,6 +110,7 @@ public class ExplorerFormTests : IDisposable
 		Assert.NotSame(before, Node("rtnode1"));
 		Assert.Equal(3, Root.Nodes.Count);
 		Directory.Delete(Path.Combine(nodesDir, "rtnode9"), true);
+		Directory.Delete(Path.Combine(nodesDir, "rtnode8"), true);
 	}
 
 	[Fact]
@@ -138,13 +141,18 @@ public class ExplorerFormTests : IDisposable
 	public void ConnectsAndDisconnectsTheController()
 	{
 		TreeNode node = Node("LabNode");
-		Click(node);
+		Click(Node("rtnode1"));
 		node.Expand();
-		TreeNode host = node.Nodes[1];
+		TreeNode host = node.Nodes[0];
+		PopupItem(host).PerformClick();
+		Assert.Equal("Disconnect", PopupItem(host).Text);
+		host = node.Nodes[1];
 		MenuItem connect = PopupItem(host);
 		Assert.Equal("Connect", connect.Text);
 		connect.PerformClick();
 		Assert.Equal(Color.PaleVioletRed, host.BackColor);
+		Assert.NotEqual(Color.PaleVioletRed, node.Nodes[0].BackColor);
+		Assert.Equal("Connect", PopupItem(node.Nodes[0]).Text);
 
 		Click(node);
 		node.Collapse();
@@ -156,6 +164,7 @@ public class ExplorerFormTests : IDisposable
 		Assert.Equal("Disconnect", disconnect.Text);
 		disconnect.PerformClick();
 		Assert.NotEqual(Color.PaleVioletRed, host.BackColor);
+		Assert.Equal("Connect", PopupItem(host).Text);
 
 		Click(node);
 		node.Collapse();
