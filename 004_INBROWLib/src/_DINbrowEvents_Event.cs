@@ -25,8 +25,13 @@ namespace INBROWLib
 
     internal sealed partial class _DINbrowEvents_EventProvider
     {
+        /// The finalizer: the garbage collector runs the same clean-up as Dispose.
+        ~_DINbrowEvents_EventProvider() {
+            Cleanup();
+        }
+
         /// Unadvises every sink still connected and releases the connection point.
-        public void Finalize() {
+        private void Cleanup() {
             System.Threading.Monitor.Enter(this);
             try {
                 if (m_ConnectionPoint != null) {

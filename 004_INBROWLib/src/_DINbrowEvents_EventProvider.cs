@@ -97,7 +97,7 @@ namespace INBROWLib {
 
         /// Public clean up method.
         public void Dispose() {
-            Finalize();  /// Depend on finalizer to do the job.
+            Cleanup();  /// The finalizer's job, which C# can't call directly.
             GC.SuppressFinalize(this);
         }
     }

@@ -80,7 +80,7 @@ public const int NTX_SYSTEM_EVENT_NOTIFICATIONS = 4;
 
 //dependent notification client events
 //-----------------------------------------------------------------------
-public const int DEPENDENT_REGISTERED = 7;	
+public const int DEPENDENT_REGISTERED = 1;	
 public const int DEPENDENT_UNREGISTERED = 2;	
 public const int DEPENDENT_TERMINATED = 3;	
 

@@ -1,6 +1,7 @@
 using System;
 using System.IO;
 using System.Reflection;
+using System.Runtime.CompilerServices;
 using System.Runtime.InteropServices;
 using INBROWLib;
 using INbrowControl;
@@ -70,5 +71,18 @@ public class INbrowTests
 		((IDisposable)events).Dispose();
 		control.SetSelected("A");
 		Assert.Equal(0, calls);
+
+		AdviseAndDrop(control, () => calls++);
+		GC.Collect();
+		GC.WaitForPendingFinalizers();
+		control.SetSelected("A");
+		Assert.Equal(0, calls);
+	}
+
+	// A provider that nobody disposes: its finalizer unadvises the sink.
+	[MethodImpl(MethodImplOptions.NoInlining)]
+	static void AdviseAndDrop(object control, _DINbrowEvents_SelectionChangedEventHandler handler)
+	{
+		ProviderOn(control).SelectionChanged += handler;
 	}
 }
