@@ -154,7 +154,6 @@ Public Class MenuDlg
         IDC_ELEMENTS.Columns.Add(IDS_NAME, ColumnWidth, HorizontalAlignment.Left)
         IDC_ELEMENTS.Columns.Add(IDS_TYPE, ColumnWidth, HorizontalAlignment.Left)
 
-        Dim pStep As STEPINFO = New STEPINFO
         CppWiz.GetServers()
         CppWiz.GetPolls()
         CppWiz.GetInts()
@@ -165,13 +164,13 @@ Public Class MenuDlg
         IDC_DELELEMENT.Enabled = False
         IDC_MENUSERVER.Checked = True
 
-        ' Slot numbers must match TYPE_SERVER through TYPE_CLIENT. Every add, edit and delete
-        ' picks its dialog by that index. Slots 5 and 6 stay Nothing.
-        m_dlg(0) = New ServerDlg()
-        m_dlg(1) = New PollDlg()
-        m_dlg(2) = New IntDlg()
-        m_dlg(3) = New MemDlg()
-        m_dlg(4) = New ClientDlg()
+        ' Every add, edit and delete picks its dialog by the element's TYPE_ index. Slots 5 and 6
+        ' stay Nothing.
+        m_dlg(TYPE_SERVER) = New ServerDlg()
+        m_dlg(TYPE_POLL) = New PollDlg()
+        m_dlg(TYPE_INT) = New IntDlg()
+        m_dlg(TYPE_MEM) = New MemDlg()
+        m_dlg(TYPE_CLIENT) = New ClientDlg()
     End Sub
 
     ''' <summary>

@@ -32,9 +32,8 @@ Partial Friend Class ServerDlg
             Loop Until m_menu.FindName(.name) = False
 
             'default to a data mailbox
-            .iType = 0
-            ' Index 0 is the first IDC_TYPE item, "Data mailbox".
-            .type = 0
+            .iType = MenuDlg.TYPE_SERVER
+            .type = PROCTYPE.DATAMBX
             .prio = 160
             ' Held in bytes. The dialog shows it in kilobytes, so 4096 is shown as 4.
             .stacksize = 4096
@@ -44,12 +43,12 @@ Partial Friend Class ServerDlg
     End Sub
 
     Public Overrides Sub AddSources()
-        Dim sName, text As String
+        Dim text As String
 
-        ' Only the low level types (2 and 4) get an extern and a global object. Remove deletes
+        ' Only the low level types get an extern and a global object. Remove deletes
         ' these under the same condition.
         With m_si
-            If .type = 2 Then
+            If .type = PROCTYPE.LLMBX Then
                 'with a low level message mailbox
                 'insert "extern"
                 text = "extern CILLMbx" + vbTab + .name + ";" + Environment.NewLine
@@ -57,7 +56,7 @@ Partial Friend Class ServerDlg
                 'create the global
                 text = "CILLMbx" + vbTab + .name + ";" + Environment.NewLine
                 InsertInMain("globals", text)
-            ElseIf .type = 4 Then
+            ElseIf .type = PROCTYPE.LLSEMAPHORE Then
                 'with a low level semaphore
                 'insert "extern"
                 text = "extern CILLSemaphore" + vbTab + .name + ";" + Environment.NewLine
@@ -97,7 +96,7 @@ Partial Friend Class ServerDlg
             .stacksize *= 1024
             ' Only the low level mailbox uses message and queue sizes. For other types the
             ' previous values are kept but never emitted.
-            If IDC_TYPE.SelectedIndex = 2 Then
+            If IDC_TYPE.SelectedIndex = PROCTYPE.LLMBX Then
                 .msgsize = CheckNum(IDC_MAXMSG, "Please enter a decimal or hexadecimal value" + Environment.NewLine + "between 1 and 256.", 1, 256)
                 If .msgsize = -1 Then
                     Exit Function
@@ -164,7 +163,7 @@ Partial Friend Class ServerDlg
     Public Sub New()
         MyBase.New()
         InitializeComponent()
-        m_sTag = "//{{MBXSEMS : "
+        m_sTag = CppWiz.TAG_SERVER
     End Sub
 
     ''' <summary>
@@ -176,7 +175,7 @@ Partial Friend Class ServerDlg
             RemoveFromHeader("includes", .name)
             RemoveFromHeader("members", "(" + .name + ")")
             RemoveFromMain("create", "(" + .name + ",")
-            If .type = 2 Or .type = 4 Then
+            If .type = PROCTYPE.LLMBX Or .type = PROCTYPE.LLSEMAPHORE Then
                 RemoveFromHeader("externs", .name)
                 RemoveFromMain("globals", .name)
             End If
@@ -343,8 +342,8 @@ Partial Friend Class ServerDlg
 
     Private Sub TypeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles IDC_TYPE.SelectedIndexChanged
         Dim bVisible As Boolean = False
-        ' Index 2 is "Low level mailbox", the only type with message and queue sizes.
-        If IDC_TYPE.SelectedIndex = 2 Then
+        ' The low level mailbox is the only type with message and queue sizes.
+        If IDC_TYPE.SelectedIndex = PROCTYPE.LLMBX Then
             bVisible = True
         End If
         IDC_CMAXMSG.Visible = bVisible
