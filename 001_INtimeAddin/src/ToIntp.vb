@@ -220,16 +220,16 @@ Public Class ToIntp
         projobj.OwnerKey = "{D987F051-CB2C-4081-A03B-E8D10A4A0B36}"
         ' Saved now: the changes of a project removed from the solution would be lost.
         projobj.Save()
-        Connect.MsgWin("Updating solution file " & CType(sol, EnvDTE._Solution).FullName)
+        Connect.MsgWin("Updating solution file " & sol.FullName)
         Dim projNameSav As String
         ' The name is saved before the project is removed from the solution, for use in the final
         ' message.
         projNameSav = proj.Name
-        CType(sol, EnvDTE._Solution).Remove(proj)
+        sol.Remove(proj)
         ' A failed add is only reported. The function still returns 1, so the solution is closed
         ' and reopened anyway.
         Try
-            CType(sol, EnvDTE._Solution).AddFromFile(intpfile, False)
+            sol.AddFromFile(intpfile, False)
         Catch e As Exception
             Connect.MsgWin("Exception while adding .intp: " & e.Message)
         End Try

@@ -103,7 +103,7 @@ Sub ConvertDebug(ByVal cfg As Microsoft.VisualStudio.VCProjectEngine.VCConfigura
         linker.AdditionalDependencies = depend
     End If
 
-	'look on ocular linker line for /SAFESEH:NO, if necessary
+	'look on the linker line for /SAFESEH:NO, if necessary
 	'add it to AdditionalOptions
     stpos = InStr(linker.AdditionalOptions, "/SAFESEH:NO")
     ' The search is case-sensitive, so a lowercase "/safeseh:no" does not count and the option is
@@ -158,7 +158,7 @@ Sub ConvertRelease(ByVal cfg As Microsoft.VisualStudio.VCProjectEngine.VCConfigu
         linker.AdditionalDependencies = depend
     End If
 
-	'look on ocular linker line for /SAFESEH:NO, if necessary
+	'look on the linker line for /SAFESEH:NO, if necessary
 	'add it to AdditionalOptions
     stpos = InStr(linker.AdditionalOptions, "/SAFESEH:NO")
     If stpos = 0 Then
