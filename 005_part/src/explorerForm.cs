@@ -373,9 +373,6 @@ public class explorerForm : System.Windows.Forms.Form {
         private void menuItem_Click(Object sender, System.EventArgs e) {
 
             StringBuilder rtAddress = new StringBuilder(128);
-            StringBuilder ntxAddress = new StringBuilder(128);
-
-            int result;
 
             // Resolves the parent real-time node's name to an address. If the lookup fails, the
             // name itself is passed on as the address.
@@ -413,7 +410,6 @@ public class explorerForm : System.Windows.Forms.Form {
             }
 
             MenuItem currentMenuItem;
-            StringBuilder ntxAddress = new StringBuilder(128);
             nodeInfo currentNodeInfo = (nodeInfo) m_mySelectedNode.Tag;
 
             if (currentNodeInfo.isClickable) {
