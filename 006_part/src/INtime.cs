@@ -173,25 +173,22 @@ public struct RECEIVEINFO {
 
 static unsafe void CopyGenAddr( byte* _pDst, ref GENADDR pSrc )
 	{
-	unsafe{
 		int i;
 		byte bCopy = pSrc.byAddressLen;
-		((byte*)_pDst)[0] = bCopy;
+		_pDst[0] = bCopy;
 		int nCopy = bCopy;
 
 		((short*)_pDst)[1] = pSrc.wPortId;
 
 		nCopy = Math.Min( nCopy, 28 );
 		for (i = 0; i < nCopy; i++)
-			((byte*)&_pDst[4])[i] = pSrc.Address[i];
-		}
+			_pDst[4 + i] = pSrc.Address[i];
 	return;
 }
 
 static unsafe void CopyGenAddr( ref GENADDR pDst, byte* _pSrc )
 	{
-	unsafe{
-	pDst.byAddressLen = ((byte*)_pSrc)[0];
+	pDst.byAddressLen = _pSrc[0];
 
 	int nCopy = pDst.byAddressLen;
 
@@ -199,8 +196,7 @@ static unsafe void CopyGenAddr( ref GENADDR pDst, byte* _pSrc )
 
 	nCopy = Math.Min( nCopy, 28 );
 	for (int i = 0; i < nCopy; i++)
-		pDst.Address[i] = ((byte*)&_pSrc[4])[i];
-		}
+		pDst.Address[i] = _pSrc[4 + i];
 	return;
 }
 
@@ -219,7 +215,7 @@ static unsafe sbyte* GetUnmanagedString(string str)
 static unsafe void FreeUnmanagedString(sbyte* _psz)
 {
 	if (_psz != null)
-		Marshal.FreeHGlobal( new IntPtr( (void*)_psz ) );
+		Marshal.FreeHGlobal( new IntPtr( _psz ) );
 	return;
 }
 
@@ -237,7 +233,7 @@ static unsafe byte* GetBytes( int wLen )
 //frees memory region
 static unsafe void FreeBytes( byte* _p)
 {	
-	Marshal.FreeHGlobal( new IntPtr( (void*)_p ) );
+	Marshal.FreeHGlobal( new IntPtr( _p ) );
 	return;
 }
 
@@ -511,7 +507,7 @@ public static short ntxReadRt2Bytes(byte [] aSrc, int pSrc) {
 //-----------------------------------------
 public static int ntxReadRt4Bytes(byte [] aSrc, int pSrc) {
 
-	return (int)((((aSrc[pSrc+3] << 8) | aSrc[pSrc+2]) << 8) |
+	return ((((aSrc[pSrc+3] << 8) | aSrc[pSrc+2]) << 8) |
 	       aSrc[pSrc+1]) << 8 | aSrc[pSrc];
 }
 
@@ -560,7 +556,7 @@ public static unsafe void ntxReceiveRtMessage( int hPort,
 		CopyGenAddr( ref pReceiveInfo.RemoteAddress, &_pRIBytes[50] );
 		pReceiveInfo.wControlLength = (short)*(ushort*)&_pRIBytes[82];
 
-		int nControl = Math.Min( (int)*(ushort*)&_pRIBytes[82], nControlMax );
+		int nControl = Math.Min( *(ushort*)&_pRIBytes[82], nControlMax );
 		for (int i = 0; i < nControl; i++)
 			pControl[i] = _pRIBytes[84 + i];
 
@@ -569,7 +565,7 @@ public static unsafe void ntxReceiveRtMessage( int hPort,
 	}
 	finally{
 		if (_pB != null) 
-			Module.ntxReleaseRtBuffer( hPort, (void*)_pB );
+			Module.ntxReleaseRtBuffer( hPort, _pB );
 		FreeBytes( _pRIBytes );
 	}
 
@@ -602,7 +598,7 @@ public static unsafe void ntxReceiveRtReply( int hPort, int wTransId,
 		CopyGenAddr( ref pReceiveInfo.RemoteAddress, &_pRIBytes[50] );
 		pReceiveInfo.wControlLength = (short)*(ushort*)&_pRIBytes[82];
 
-		int nControl = Math.Min( (int)*(ushort*)&_pRIBytes[82], nControlMax );
+		int nControl = Math.Min( *(ushort*)&_pRIBytes[82], nControlMax );
 		for (int i = 0; i < nControl; i++)
 			pControl[i] = _pRIBytes[84 + i];
 
@@ -611,7 +607,7 @@ public static unsafe void ntxReceiveRtReply( int hPort, int wTransId,
 	}
 	finally{
 		if (_pB != null) 
-			Module.ntxReleaseRtBuffer( hPort, (void*)_pB );
+			Module.ntxReleaseRtBuffer( hPort, _pB );
 		FreeBytes( _pRIBytes );
 	}
 
@@ -761,7 +757,7 @@ public static unsafe void ntxWriteRtBytes(byte[] pSrc, int hDst,  int pDst, int 
 	short status = Module.ntxCopyRtData(NTX_LOCAL,  _Pb, hDst, 
 				  (void*)(uint)pDst, (uint)len);
 
-	FreeBytes( (byte*)_Pb );
+	FreeBytes( _Pb );
 	if (status != E_OK)		
 		throw new INtimeException( status);
 
