@@ -18,27 +18,27 @@ internal class Module
 	[DllImport("ntxdot.dll", CallingConvention = CallingConvention.Cdecl, CharSet = CharSet.None, EntryPoint = "ntxAttachRtPort", ExactSpelling = false, PreserveSig = true, SetLastError = false)]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
 	[SuppressUnmanagedCodeSecurity]
-	public static extern short ntxAttachRtPort(int p0, int p1);
+	public static extern short ntxAttachRtPort(int hPort, int hSinkPort);
 
 	[DllImport("ntxdot.dll", CallingConvention = CallingConvention.Cdecl, CharSet = CharSet.None, EntryPoint = "ntxBindRtPort", ExactSpelling = false, PreserveSig = true, SetLastError = false)]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
 	[SuppressUnmanagedCodeSecurity]
-	public unsafe static extern short ntxBindRtPort(int p0, _GENADDR* p1);
+	public unsafe static extern short ntxBindRtPort(int hPort, _GENADDR* pAddress);
 
 	[DllImport("ntxdot.dll", CallingConvention = CallingConvention.Cdecl, CharSet = CharSet.None, EntryPoint = "ntxCancelRtTransaction", ExactSpelling = false, PreserveSig = true, SetLastError = false)]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
 	[SuppressUnmanagedCodeSecurity]
-	public static extern short ntxCancelRtTransaction(int p0, ushort p1);
+	public static extern short ntxCancelRtTransaction(int hPort, ushort wTransId);
 
 	[DllImport("ntxdot.dll", CallingConvention = CallingConvention.Cdecl, CharSet = CharSet.None, EntryPoint = "ntxCatalogNtxHandle", ExactSpelling = false, PreserveSig = true, SetLastError = false)]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
 	[SuppressUnmanagedCodeSecurity]
-	public unsafe static extern short ntxCatalogNtxHandle(int p0, int p1, sbyte* p2);
+	public unsafe static extern short ntxCatalogNtxHandle(int hProcess, int hObject, sbyte* pszName);
 
 	[DllImport("ntxdot.dll", CallingConvention = CallingConvention.Cdecl, CharSet = CharSet.None, EntryPoint = "ntxConnectRtPort", ExactSpelling = false, PreserveSig = true, SetLastError = false)]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
 	[SuppressUnmanagedCodeSecurity]
-	public unsafe static extern short ntxConnectRtPort(int p0, _GENADDR* p1);
+	public unsafe static extern short ntxConnectRtPort(int hPort, _GENADDR* pAddress);
 
 	[DllImport("ntxdot.dll", CallingConvention = CallingConvention.Cdecl, CharSet = CharSet.None, EntryPoint = "ntxGetLastRtError", ExactSpelling = false, PreserveSig = true, SetLastError = false)]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
@@ -52,7 +52,7 @@ internal class Module
 	[DllImport("ntxdot.dll", CallingConvention = CallingConvention.Cdecl, CharSet = CharSet.None, EntryPoint = "ntxCreateRtMailbox", ExactSpelling = false, PreserveSig = true, SetLastError = false)]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
 	[SuppressUnmanagedCodeSecurity]
-	public static extern int ntxCreateRtMailbox(int p0, uint p1);
+	public static extern int ntxCreateRtMailbox(int hLoc, uint dwFlags);
 
 	/// <summary>
 	/// The three ushort arguments are explicitly marshalled as U2 so they stay 16 bits wide on the
@@ -62,7 +62,7 @@ internal class Module
 	[DllImport("ntxdot.dll", CallingConvention = CallingConvention.Cdecl, CharSet = CharSet.None, EntryPoint = "ntxCreateRtPort", ExactSpelling = false, PreserveSig = true, SetLastError = false)]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
 	[SuppressUnmanagedCodeSecurity]
-	public unsafe static extern int ntxCreateRtPort(int p0, sbyte* p1, [MarshalAs(UnmanagedType.U2)] ushort p2, [MarshalAs(UnmanagedType.U2)] ushort p3, [MarshalAs(UnmanagedType.U2)] ushort p4, uint p5);
+	public unsafe static extern int ntxCreateRtPort(int hLoc, sbyte* pszServiceName, [MarshalAs(UnmanagedType.U2)] ushort wPortNumber, [MarshalAs(UnmanagedType.U2)] ushort wMaxTransactions, [MarshalAs(UnmanagedType.U2)] ushort wFlags, uint dwHeapSize);
 
 	/// <summary>
 	/// Each of the sbyte pointers must point to a null-terminated byte string. The void pointer,
@@ -72,32 +72,32 @@ internal class Module
 	[DllImport("ntxdot.dll", CallingConvention = CallingConvention.Cdecl, CharSet = CharSet.None, EntryPoint = "ntxCreateRtProcess", ExactSpelling = false, PreserveSig = true, SetLastError = false)]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
 	[SuppressUnmanagedCodeSecurity]
-	public unsafe static extern int ntxCreateRtProcess(int p0, sbyte* p1, sbyte* p2, void* p3, uint p4);
+	public unsafe static extern int ntxCreateRtProcess(int hLoc, sbyte* pszName, sbyte* pszArgs, void* pAttributes, uint dwFlags);
 
 	[DllImport("ntxdot.dll", CallingConvention = CallingConvention.Cdecl, CharSet = CharSet.None, EntryPoint = "ntxCreateRtSemaphore", ExactSpelling = false, PreserveSig = true, SetLastError = false)]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
 	[SuppressUnmanagedCodeSecurity]
-	public static extern int ntxCreateRtSemaphore(int p0, uint p1, uint p2, uint p3);
+	public static extern int ntxCreateRtSemaphore(int hLoc, uint dwInitCount, uint dwMaxCount, uint dwFlags);
 
 	[DllImport("ntxdot.dll", CallingConvention = CallingConvention.Cdecl, CharSet = CharSet.None, EntryPoint = "ntxDeleteRtMailbox", ExactSpelling = false, PreserveSig = true, SetLastError = false)]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
 	[SuppressUnmanagedCodeSecurity]
-	public static extern short ntxDeleteRtMailbox(int p0);
+	public static extern short ntxDeleteRtMailbox(int hMailbox);
 
 	[DllImport("ntxdot.dll", CallingConvention = CallingConvention.Cdecl, CharSet = CharSet.None, EntryPoint = "ntxDeleteRtPort", ExactSpelling = false, PreserveSig = true, SetLastError = false)]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
 	[SuppressUnmanagedCodeSecurity]
-	public static extern short ntxDeleteRtPort(int p0);
+	public static extern short ntxDeleteRtPort(int hPort);
 
 	[DllImport("ntxdot.dll", CallingConvention = CallingConvention.Cdecl, CharSet = CharSet.None, EntryPoint = "ntxDeleteRtSemaphore", ExactSpelling = false, PreserveSig = true, SetLastError = false)]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
 	[SuppressUnmanagedCodeSecurity]
-	public static extern short ntxDeleteRtSemaphore(int p0);
+	public static extern short ntxDeleteRtSemaphore(int hSemaphore);
 
 	[DllImport("ntxdot.dll", CallingConvention = CallingConvention.Cdecl, CharSet = CharSet.None, EntryPoint = "ntxDetachRtPort", ExactSpelling = false, PreserveSig = true, SetLastError = false)]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
 	[SuppressUnmanagedCodeSecurity]
-	public static extern short ntxDetachRtPort(int p0);
+	public static extern short ntxDetachRtPort(int hPort);
 
 	/// <summary>
 	/// Together with ntxGetNextLocation, this enumerates the known locations. The int value
@@ -111,7 +111,7 @@ internal class Module
 	[DllImport("ntxdot.dll", CallingConvention = CallingConvention.Cdecl, CharSet = CharSet.None, EntryPoint = "ntxGetLocationByName", ExactSpelling = false, PreserveSig = true, SetLastError = false)]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
 	[SuppressUnmanagedCodeSecurity]
-	public unsafe static extern int ntxGetLocationByName(sbyte* p0);
+	public unsafe static extern int ntxGetLocationByName(sbyte* pszName);
 
 	/// <summary>
 	/// The return is a raw pointer to a null-terminated byte string owned by the native side.
@@ -122,17 +122,17 @@ internal class Module
 	[DllImport("ntxdot.dll", CallingConvention = CallingConvention.Cdecl, CharSet = CharSet.None, EntryPoint = "ntxGetNameOfLocation", ExactSpelling = false, PreserveSig = true, SetLastError = false)]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
 	[SuppressUnmanagedCodeSecurity]
-	public unsafe static extern sbyte* ntxGetNameOfLocation(int p0);
+	public unsafe static extern sbyte* ntxGetNameOfLocation(int hLoc);
 
 	[DllImport("ntxdot.dll", CallingConvention = CallingConvention.Cdecl, CharSet = CharSet.None, EntryPoint = "ntxGetNextLocation", ExactSpelling = false, PreserveSig = true, SetLastError = false)]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
 	[SuppressUnmanagedCodeSecurity]
-	public static extern int ntxGetNextLocation(int p0);
+	public static extern int ntxGetNextLocation(int hLoc);
 
 	[DllImport("ntxdot.dll", CallingConvention = CallingConvention.Cdecl, CharSet = CharSet.None, EntryPoint = "ntxGetRootRtProcess", ExactSpelling = false, PreserveSig = true, SetLastError = false)]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
 	[SuppressUnmanagedCodeSecurity]
-	public static extern int ntxGetRootRtProcess(int p0);
+	public static extern int ntxGetRootRtProcess(int hLoc);
 
 	/// <summary>
 	/// Same ownership rule as ntxGetNameOfLocation: the returned pointer is read-only native
@@ -141,27 +141,27 @@ internal class Module
 	[DllImport("ntxdot.dll", CallingConvention = CallingConvention.Cdecl, CharSet = CharSet.None, EntryPoint = "ntxGetRtErrorName", ExactSpelling = false, PreserveSig = true, SetLastError = false)]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
 	[SuppressUnmanagedCodeSecurity]
-	public unsafe static extern sbyte* ntxGetRtErrorName(short p0);
+	public unsafe static extern sbyte* ntxGetRtErrorName(short status);
 
 	[DllImport("ntxdot.dll", CallingConvention = CallingConvention.Cdecl, CharSet = CharSet.None, EntryPoint = "ntxGetRtPortAttributes", ExactSpelling = false, PreserveSig = true, SetLastError = false)]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
 	[SuppressUnmanagedCodeSecurity]
-	public unsafe static extern short ntxGetRtPortAttributes(int p0, _PORTINFO* p1);
+	public unsafe static extern short ntxGetRtPortAttributes(int hPort, _PORTINFO* pPortInfo);
 
 	[DllImport("ntxdot.dll", CallingConvention = CallingConvention.Cdecl, CharSet = CharSet.None, EntryPoint = "ntxGetRtServiceAttributes", ExactSpelling = false, PreserveSig = true, SetLastError = false)]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
 	[SuppressUnmanagedCodeSecurity]
-	public unsafe static extern short ntxGetRtServiceAttributes(int p0, _SERVICEATTRS* p1);
+	public unsafe static extern short ntxGetRtServiceAttributes(int hPort, _SERVICEATTRS* pAttributes);
 
 	[DllImport("ntxdot.dll", CallingConvention = CallingConvention.Cdecl, CharSet = CharSet.None, EntryPoint = "ntxGetRtSize", ExactSpelling = false, PreserveSig = true, SetLastError = false)]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
 	[SuppressUnmanagedCodeSecurity]
-	public static extern uint ntxGetRtSize(int p0);
+	public static extern uint ntxGetRtSize(int hObject);
 
 	[DllImport("ntxdot.dll", CallingConvention = CallingConvention.Cdecl, CharSet = CharSet.None, EntryPoint = "ntxGetRtStatus", ExactSpelling = false, PreserveSig = true, SetLastError = false)]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
 	[SuppressUnmanagedCodeSecurity]
-	public static extern short ntxGetRtStatus(int p0);
+	public static extern short ntxGetRtStatus(int hLoc);
 
 	/// <summary>
 	/// The return value is marshalled as an unsigned 16-bit value, so it has to be compared as a
@@ -171,12 +171,12 @@ internal class Module
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
 	[SuppressUnmanagedCodeSecurity]
 	[return: MarshalAs(UnmanagedType.U2)]
-	public static extern ushort ntxGetType(int p0);
+	public static extern ushort ntxGetType(int hObject);
 
 	[DllImport("ntxdot.dll", CallingConvention = CallingConvention.Cdecl, CharSet = CharSet.None, EntryPoint = "ntxImportRthandle", ExactSpelling = false, PreserveSig = true, SetLastError = false)]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
 	[SuppressUnmanagedCodeSecurity]
-	public static extern int ntxImportRthandle(short p0, int p1);
+	public static extern int ntxImportRthandle(short incomingObject, int hObjectSource);
 
 	/// <summary>
 	/// The caller supplies both the byte buffer and its length, so the length passed must not
@@ -186,22 +186,22 @@ internal class Module
 	[DllImport("ntxdot.dll", CallingConvention = CallingConvention.Cdecl, CharSet = CharSet.None, EntryPoint = "ntxLoadRtErrorStringA", ExactSpelling = false, PreserveSig = true, SetLastError = false)]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
 	[SuppressUnmanagedCodeSecurity]
-	public unsafe static extern int ntxLoadRtErrorStringA(short p0, sbyte* p1, int p2);
+	public unsafe static extern int ntxLoadRtErrorStringA(short status, sbyte* pBuffer, int bufferLength);
 
 	[DllImport("ntxdot.dll", CallingConvention = CallingConvention.Cdecl, CharSet = CharSet.None, EntryPoint = "ntxLookupNtxhandle", ExactSpelling = false, PreserveSig = true, SetLastError = false)]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
 	[SuppressUnmanagedCodeSecurity]
-	public unsafe static extern int ntxLookupNtxhandle(int p0, sbyte* p1, uint p2);
+	public unsafe static extern int ntxLookupNtxhandle(int hProcess, sbyte* pszName, uint dwMilliseconds);
 
 	[DllImport("ntxdot.dll", CallingConvention = CallingConvention.Cdecl, CharSet = CharSet.None, EntryPoint = "ntxNotifyEvent", ExactSpelling = false, PreserveSig = true, SetLastError = false)]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
 	[SuppressUnmanagedCodeSecurity]
-	public unsafe static extern short ntxNotifyEvent(uint p0, uint p1, _NTXEVENTINFO* p2);
+	public unsafe static extern short ntxNotifyEvent(uint dwNotifyTypes, uint dwMilliseconds, _NTXEVENTINFO* pEventInfo);
 
 	[DllImport("ntxdot.dll", CallingConvention = CallingConvention.Cdecl, CharSet = CharSet.None, EntryPoint = "ntxCopyRtData", ExactSpelling = false, PreserveSig = true, SetLastError = false)]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
 	[SuppressUnmanagedCodeSecurity]
-	public unsafe static extern short ntxCopyRtData(int p0, void* p1, int p2, void* p3, uint p4);
+	public unsafe static extern short ntxCopyRtData(int hSrc, void* pSrc, int hDst, void* pDst, uint dwLength);
 
 	/// <summary>
 	/// The uint argument is the capacity of the destination buffer, and the ushort result is a
@@ -210,7 +210,7 @@ internal class Module
 	[DllImport("ntxdot.dll", CallingConvention = CallingConvention.Cdecl, CharSet = CharSet.None, EntryPoint = "ntxReceiveRtData", ExactSpelling = false, PreserveSig = true, SetLastError = false)]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
 	[SuppressUnmanagedCodeSecurity]
-	public unsafe static extern ushort ntxReceiveRtData(int p0, void* p1, uint p2);
+	public unsafe static extern ushort ntxReceiveRtData(int hMailbox, void* pBuffer, uint dwLength);
 
 	/// <summary>
 	/// The third argument is passed by ref, so the native side can write into it. The caller's
@@ -219,7 +219,7 @@ internal class Module
 	[DllImport("ntxdot.dll", CallingConvention = CallingConvention.Cdecl, CharSet = CharSet.None, EntryPoint = "ntxReceiveRtHandle", ExactSpelling = false, PreserveSig = true, SetLastError = false)]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
 	[SuppressUnmanagedCodeSecurity]
-	public static extern int ntxReceiveRtHandle(int p0, uint p1, ref int p2);
+	public static extern int ntxReceiveRtHandle(int hMailbox, uint dwMilliseconds, ref int hResponse);
 
 	/// <summary>
 	/// Takes back a buffer obtained from ntxReceiveRtMessage, ntxReceiveRtReply or
@@ -229,7 +229,7 @@ internal class Module
 	[DllImport("ntxdot.dll", CallingConvention = CallingConvention.Cdecl, CharSet = CharSet.None, EntryPoint = "ntxReleaseRtBuffer", ExactSpelling = false, PreserveSig = true, SetLastError = false)]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
 	[SuppressUnmanagedCodeSecurity]
-	public unsafe static extern short ntxReleaseRtBuffer(int p0, void* p1);
+	public unsafe static extern short ntxReleaseRtBuffer(int hPort, void* pBuffer);
 
 	/// <summary>
 	/// The returned byte pointer refers to memory owned by the native side rather than the managed
@@ -239,7 +239,7 @@ internal class Module
 	[DllImport("ntxdot.dll", CallingConvention = CallingConvention.Cdecl, CharSet = CharSet.None, EntryPoint = "ntxReceiveRtMessage", ExactSpelling = false, PreserveSig = true, SetLastError = false)]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
 	[SuppressUnmanagedCodeSecurity]
-	public unsafe static extern byte* ntxReceiveRtMessage(int p0, uint p1, _RECEIVEINFO* p2);
+	public unsafe static extern byte* ntxReceiveRtMessage(int hPort, uint dwMilliseconds, _RECEIVEINFO* pReceiveInfo);
 
 	/// <summary>
 	/// The ushort argument matches the value returned by ntxSendRtMessageRSVP. As with
@@ -249,22 +249,22 @@ internal class Module
 	[DllImport("ntxdot.dll", CallingConvention = CallingConvention.Cdecl, CharSet = CharSet.None, EntryPoint = "ntxReceiveRtReply", ExactSpelling = false, PreserveSig = true, SetLastError = false)]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
 	[SuppressUnmanagedCodeSecurity]
-	public unsafe static extern byte* ntxReceiveRtReply(int p0, ushort p1, uint p2, _RECEIVEINFO* p3);
+	public unsafe static extern byte* ntxReceiveRtReply(int hPort, ushort wTransId, uint dwMilliseconds, _RECEIVEINFO* pReceiveInfo);
 
 	[DllImport("ntxdot.dll", CallingConvention = CallingConvention.Cdecl, CharSet = CharSet.None, EntryPoint = "ntxRegisterDependency", ExactSpelling = false, PreserveSig = true, SetLastError = false)]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
 	[SuppressUnmanagedCodeSecurity]
-	public unsafe static extern short ntxRegisterDependency(sbyte* p0, uint p1);
+	public unsafe static extern short ntxRegisterDependency(sbyte* pszName, uint dwMilliseconds);
 
 	[DllImport("ntxdot.dll", CallingConvention = CallingConvention.Cdecl, CharSet = CharSet.None, EntryPoint = "ntxRegisterSponsor", ExactSpelling = false, PreserveSig = true, SetLastError = false)]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
 	[SuppressUnmanagedCodeSecurity]
-	public unsafe static extern short ntxRegisterSponsor(sbyte* p0);
+	public unsafe static extern short ntxRegisterSponsor(sbyte* pszName);
 
 	[DllImport("ntxdot.dll", CallingConvention = CallingConvention.Cdecl, CharSet = CharSet.None, EntryPoint = "ntxReleaseRtSemaphore", ExactSpelling = false, PreserveSig = true, SetLastError = false)]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
 	[SuppressUnmanagedCodeSecurity]
-	public static extern short ntxReleaseRtSemaphore(int p0, ushort p1);
+	public static extern short ntxReleaseRtSemaphore(int hSemaphore, ushort wUnits);
 
 	/// <summary>
 	/// The length is marshalled as a 16-bit value, so no more than 65535 bytes can be sent in a
@@ -274,12 +274,12 @@ internal class Module
 	[DllImport("ntxdot.dll", CallingConvention = CallingConvention.Cdecl, CharSet = CharSet.None, EntryPoint = "ntxSendRtData", ExactSpelling = false, PreserveSig = true, SetLastError = false)]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
 	[SuppressUnmanagedCodeSecurity]
-	public unsafe static extern short ntxSendRtData(int p0, void* p1, [MarshalAs(UnmanagedType.U2)] ushort p2);
+	public unsafe static extern short ntxSendRtData(int hMailbox, void* pData, [MarshalAs(UnmanagedType.U2)] ushort wLength);
 
 	[DllImport("ntxdot.dll", CallingConvention = CallingConvention.Cdecl, CharSet = CharSet.None, EntryPoint = "ntxSendRtHandle", ExactSpelling = false, PreserveSig = true, SetLastError = false)]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
 	[SuppressUnmanagedCodeSecurity]
-	public static extern short ntxSendRtHandle(int p0, int p1, int p2);
+	public static extern short ntxSendRtHandle(int hMailbox, int hObject, int hResponse);
 
 	/// <summary>
 	/// The lengths are narrow types: the ushort here limits the first byte block to at most 65535
@@ -291,7 +291,7 @@ internal class Module
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
 	[SuppressUnmanagedCodeSecurity]
 	[return: MarshalAs(UnmanagedType.U2)]
-	public unsafe static extern ushort ntxSendRtMessage(int p0, _GENADDR* p1, byte* p2, ushort p3, byte* p4, uint p5, ushort p6);
+	public unsafe static extern ushort ntxSendRtMessage(int hPort, _GENADDR* pAddress, byte* pControl, ushort wControlLength, byte* pData, uint dwDataLength, ushort wTransId);
 
 	/// <summary>
 	/// Hands out a native buffer that the caller is expected to fill and use, and that is later
@@ -301,7 +301,7 @@ internal class Module
 	[DllImport("ntxdot.dll", CallingConvention = CallingConvention.Cdecl, CharSet = CharSet.None, EntryPoint = "ntxRequestRtBuffer", ExactSpelling = false, PreserveSig = true, SetLastError = false)]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
 	[SuppressUnmanagedCodeSecurity]
-	public unsafe static extern byte* ntxRequestRtBuffer(int p0, uint p1);
+	public unsafe static extern byte* ntxRequestRtBuffer(int hPort, uint dwSize);
 
 	/// <summary>
 	/// Request-and-reply form of ntxSendRtMessage. It takes an extra reply buffer together with its
@@ -312,27 +312,27 @@ internal class Module
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
 	[SuppressUnmanagedCodeSecurity]
 	[return: MarshalAs(UnmanagedType.U2)]
-	public unsafe static extern ushort ntxSendRtMessageRSVP(int p0, _GENADDR* p1, byte* p2, ushort p3, byte* p4, uint p5, byte* p6, uint p7, [MarshalAs(UnmanagedType.U2)] ushort p8);
+	public unsafe static extern ushort ntxSendRtMessageRSVP(int hPort, _GENADDR* pAddress, byte* pControl, ushort wControlLength, byte* pData, uint dwDataLength, byte* pReply, uint dwReplyLength, [MarshalAs(UnmanagedType.U2)] ushort wFlags);
 
 	[DllImport("ntxdot.dll", CallingConvention = CallingConvention.Cdecl, CharSet = CharSet.None, EntryPoint = "ntxSetRtServiceAttributes", ExactSpelling = false, PreserveSig = true, SetLastError = false)]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
 	[SuppressUnmanagedCodeSecurity]
-	public unsafe static extern short ntxSetRtServiceAttributes(int p0, _SERVICEATTRS* p1);
+	public unsafe static extern short ntxSetRtServiceAttributes(int hPort, _SERVICEATTRS* pAttributes);
 
 	[DllImport("ntxdot.dll", CallingConvention = CallingConvention.Cdecl, CharSet = CharSet.None, EntryPoint = "ntxUncatalogNtxHandle", ExactSpelling = false, PreserveSig = true, SetLastError = false)]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
 	[SuppressUnmanagedCodeSecurity]
-	public unsafe static extern short ntxUncatalogNtxHandle(int p0, int p1, sbyte* p2);
+	public unsafe static extern short ntxUncatalogNtxHandle(int hProcess, int hObject, sbyte* pszName);
 
 	[DllImport("ntxdot.dll", CallingConvention = CallingConvention.Cdecl, CharSet = CharSet.None, EntryPoint = "ntxUnregisterDependency", ExactSpelling = false, PreserveSig = true, SetLastError = false)]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
 	[SuppressUnmanagedCodeSecurity]
-	public unsafe static extern short ntxUnregisterDependency(sbyte* p0);
+	public unsafe static extern short ntxUnregisterDependency(sbyte* pszName);
 
 	[DllImport("ntxdot.dll", CallingConvention = CallingConvention.Cdecl, CharSet = CharSet.None, EntryPoint = "ntxUnregisterSponsor", ExactSpelling = false, PreserveSig = true, SetLastError = false)]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
 	[SuppressUnmanagedCodeSecurity]
-	public unsafe static extern short ntxUnregisterSponsor(sbyte* p0);
+	public unsafe static extern short ntxUnregisterSponsor(sbyte* pszName);
 
 	/// <summary>
 	/// The result is an unsigned 16-bit value, so callers must compare it as a ushort rather than a
@@ -342,5 +342,5 @@ internal class Module
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
 	[SuppressUnmanagedCodeSecurity]
 	[return: MarshalAs(UnmanagedType.U2)]
-	public static extern ushort ntxWaitForRtSemaphore(int p0, ushort p1, uint p2);
+	public static extern ushort ntxWaitForRtSemaphore(int hSemaphore, ushort wUnits, uint dwMilliseconds);
 }
