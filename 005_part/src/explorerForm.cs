@@ -28,7 +28,6 @@ public class explorerForm : System.Windows.Forms.Form {
 
         private System.Windows.Forms.TreeNode m_mySelectedNode;
         private System.Windows.Forms.TreeNode m_rootNode;
-        private System.Windows.Forms.TreeNode m_rtNode;
         private RegistryWatcher m_watcher;
         public Mutex m_nodeListMutex = new Mutex();
         public ArrayList m_nodeList = new ArrayList(); 
@@ -318,19 +317,24 @@ public class explorerForm : System.Windows.Forms.Form {
         }
 
         /// <summary>
-        /// Selection is tracked by mouse position. m_rtNode keeps the last real-time node clicked;
-        /// nodeConnect and nodeDisconnect recolour the children of the clicked host's own parent.
+        /// Selection is tracked by mouse position. nodeConnect and nodeDisconnect recolour the
+        /// children of the clicked host's own parent.
         /// </summary>
         private void treeView_MouseDown(Object sender, System.Windows.Forms.MouseEventArgs e) {
 
             m_mySelectedNode = treeView.GetNodeAt (e.X, e.Y);
-            if (m_mySelectedNode != null) {
-              nodeInfo currentNodeInfo = (nodeInfo)m_mySelectedNode.Tag;
-              if (currentNodeInfo.isRtNode) {
-                m_rtNode = m_mySelectedNode;
-              }
-            }
 
+        }
+
+        /// <summary>
+        /// Clears the highlight and the controller mark of every host beside the clicked one.
+        /// isController changes with the colours, so the menu offers what each host now needs.
+        /// </summary>
+        private void clearControllers() {
+            foreach(TreeNode node in m_mySelectedNode.Parent.Nodes) {
+              node.BackColor = m_notControllerColor;
+              ((nodeInfo)node.Tag).isController = false;
+            }
         }
 
         /// <summary>
@@ -344,11 +348,7 @@ public class explorerForm : System.Windows.Forms.Form {
 
             result = ntxSetRtNodeController(rtNode, ntxNode, PreviousController,128);
             if(result == E_OK){
-              // isController changes with the colours, so the menu offers what each host now needs.
-              foreach(TreeNode node in m_mySelectedNode.Parent.Nodes) {
-                node.BackColor = m_notControllerColor;
-                ((nodeInfo)node.Tag).isController = false;
-              }
+              clearControllers();
               m_mySelectedNode.BackColor=m_controllerColor;
               ((nodeInfo)m_mySelectedNode.Tag).isController = true;
             }
@@ -362,10 +362,7 @@ public class explorerForm : System.Windows.Forms.Form {
             // An empty controller name means no controlling host. The tree changes only when ntx
             // reports E_OK.
             if(ntxSetRtNodeController(rtNode, "", PreviousController,128) == E_OK) {
-              foreach(TreeNode node in m_mySelectedNode.Parent.Nodes) {
-                node.BackColor = m_notControllerColor;
-                ((nodeInfo)node.Tag).isController = false;
-              }
+              clearControllers();
             }
 
         }
@@ -439,7 +436,7 @@ public class explorerForm : System.Windows.Forms.Form {
         /// <summary>
         /// Expanding the root triggers a rescan, with m_isRefreshing blocking re-entry while the
         /// rescan redraws the tree. Expanding a real-time node lists its reachable hosts. The node
-        /// expanded is e.Node, since the mouse-down that sets e.Node comes after it.
+        /// expanded is e.Node, since the mouse-down that sets m_mySelectedNode comes after it.
         /// </summary>
         private void treeView_AfterExpand(Object sender, System.Windows.Forms.TreeViewEventArgs e) {
           
