@@ -97,7 +97,7 @@ namespace INBROWLib {
 
         /// Public clean up method.
         public void Dispose() {
-            Cleanup();  /// The finalizer's job, which C# can't call directly.
+            Cleanup();  /// The same clean-up as the finalizer.
             GC.SuppressFinalize(this);
         }
     }
