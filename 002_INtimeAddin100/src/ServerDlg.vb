@@ -22,14 +22,9 @@ Partial Friend Class ServerDlg
         m_bNew = True
 
         'default to a unique name
-        Dim nr As Integer
         With m_si
-            nr = 0
             ' Takes the first free name. If Server1 is already taken, this picks Server2.
-            Do
-                nr += 1
-                .name = "Server" & nr.ToString
-            Loop Until m_menu.FindName(.name) = False
+            .name = UniqueName("Server")
 
             'default to a data mailbox
             .iType = MenuDlg.TYPE_SERVER
@@ -84,16 +79,10 @@ Partial Friend Class ServerDlg
         CheckParams = False
         'check the parameters and ask the user to redo them
         With m_si
-            .prio = CheckPrio(IDC_PRIO)
-            If .prio = -1 Then
+            ' The user enters the stack size in kilobytes, so an entry of 4 becomes 4096 bytes.
+            If Not CheckThread(IDC_PRIO, IDC_STACKSIZE) Then
                 Exit Function
             End If
-            .stacksize = CheckPrio(IDC_STACKSIZE)
-            If .stacksize = -1 Then
-                Exit Function
-            End If
-            ' The user enters kilobytes, so an entry of 4 becomes 4096 bytes.
-            .stacksize *= 1024
             ' Only the low level mailbox uses message and queue sizes. For other types the
             ' previous values are kept but never emitted.
             If IDC_TYPE.SelectedIndex = PROCTYPE.LLMBX Then
