@@ -167,6 +167,28 @@ static entry **find_entry(entry **list, const char *name)
     return list;
 }
 
+static short add_name(entry **list, const char *name, int handle)
+{
+    entry **at = find_entry(list, name);
+    if (*at)
+        return E_CONTEXT;
+    *at = calloc(1, sizeof(entry));
+    (*at)->name = strdup(name);
+    (*at)->handle = handle;
+    return E_OK;
+}
+
+static short remove_name(entry **list, const char *name)
+{
+    entry **at = find_entry(list, name), *gone = *at;
+    if (!gone)
+        return E_EXIST;
+    *at = gone->next;
+    free(gone->name);
+    free(gone);
+    return E_OK;
+}
+
 short ntxGetLastRtError(void) { return last_error; }
 
 /* ---- locations ---- */
@@ -224,17 +246,8 @@ short ntxCatalogNtxHandle(int process, int handle, const char *name)
     short status = E_OK;
     pthread_mutex_lock(&lock);
     object *p = get(process, T_PROCESS, &status);
-    if (p && get(handle, 0, &status)) {
-        entry **at = find_entry(&p->directory, name);
-        if (*at) {
-            status = E_CONTEXT;
-        } else {
-            *at = calloc(1, sizeof(entry));
-            (*at)->name = strdup(name);
-            (*at)->handle = handle;
-            pthread_cond_broadcast(&changed);
-        }
-    }
+    if (p && get(handle, 0, &status) && (status = add_name(&p->directory, name, handle)) == E_OK)
+        pthread_cond_broadcast(&changed);
     pthread_mutex_unlock(&lock);
     return status;
 }
@@ -244,15 +257,8 @@ short ntxUncatalogNtxHandle(int process, int handle, const char *name)
     short status = E_OK;
     pthread_mutex_lock(&lock);
     object *p = get(process, T_PROCESS, &status);
-    entry **at = p ? find_entry(&p->directory, name) : NULL;
-    if (at && *at) {
-        entry *gone = *at;
-        *at = gone->next;
-        free(gone->name);
-        free(gone);
-    } else if (p) {
-        status = E_EXIST;
-    }
+    if (p)
+        status = remove_name(&p->directory, name);
     pthread_mutex_unlock(&lock);
     return status;
 }
@@ -701,31 +707,10 @@ short ntxSetRtServiceAttributes(int port, SERVICEATTRS *attrs)
 }
 
 /* ---- sponsors and dependencies ---- */
-static short add_name(entry **list, const char *name)
-{
-    entry **at = find_entry(list, name);
-    if (*at)
-        return E_CONTEXT;
-    *at = calloc(1, sizeof(entry));
-    (*at)->name = strdup(name);
-    return E_OK;
-}
-
-static short remove_name(entry **list, const char *name)
-{
-    entry **at = find_entry(list, name), *gone = *at;
-    if (!gone)
-        return E_EXIST;
-    *at = gone->next;
-    free(gone->name);
-    free(gone);
-    return E_OK;
-}
-
 short ntxRegisterSponsor(const char *name)
 {
     pthread_mutex_lock(&lock);
-    short status = add_name(&sponsors, name);
+    short status = add_name(&sponsors, name, 0);
     pthread_cond_broadcast(&changed);
     pthread_mutex_unlock(&lock);
     return status;
@@ -749,7 +734,7 @@ short ntxRegisterDependency(const char *name, uint32_t ms)
         if (!wait_until(&until, ms))
             status = E_TIME;
     if (status == E_OK)
-        status = add_name(&dependencies, name);
+        status = add_name(&dependencies, name, 0);
     pthread_mutex_unlock(&lock);
     return status;
 }
